@@ -27,6 +27,9 @@ Public Class ClsEcomConfig
     Public Const P_CLAVE As String = "ECOM_CLAVE"
     Public Const P_JURISDICCION As String = "ECOM_JURISDICCION_DEFECTO"
     Public Const P_PROVEEDOR_SERVICIOS As String = "ECOM_PROVEEDOR_SERVICIOS"
+    Public Const P_SUME_ENTIDAD As String = "ECOM_SUME_ENTIDAD"
+    Public Const P_SUME_TIPO_SERVICIO As String = "ECOM_SUME_TIPO_SERVICIO"
+    Public Const P_SUME_TIPO_SERVICIO_ORDEN As String = "ECOM_SUME_TIPO_SERVICIO_ORDEN"
 
     ' Valor por defecto de la URL del portal.
     Private Const URL_DEFECTO As String = "https://ww3.ecomchaco.com.ar"
@@ -77,6 +80,28 @@ Public Class ClsEcomConfig
     Public Shared ReadOnly Property ProveedorServicios() As String
         Get
             Return modEntities.parametro.GetValor(P_PROVEEDOR_SERVICIOS, "", "Legajo de proveedor que se informa a ECOM en las operaciones por venta de servicios (sin orden de beneficio).")
+        End Get
+    End Property
+
+    ''' <summary>Identificador de la mutual en SUME; si no esta cargado, el nro de asociacion.</summary>
+    Public Shared ReadOnly Property EntidadSume() As String
+        Get
+            Dim _Entidad As String = modEntities.parametro.GetValor(P_SUME_ENTIDAD, "", "Identificador de la mutual en SUME (EntidadId del archivo). Vacio = ECOM_ASOCIACION.")
+            Return If(_Entidad <> "", _Entidad, Asociacion)
+        End Get
+    End Property
+
+    ''' <summary>Tipo de servicio SUME de los adelantos de sueldo (ventas de servicios).</summary>
+    Public Shared ReadOnly Property TipoServicioSume() As Integer
+        Get
+            Return CInt(Val(modEntities.parametro.GetValor(P_SUME_TIPO_SERVICIO, "1", "Tipo de servicio SUME para adelantos de sueldo (ventas de servicios).")))
+        End Get
+    End Property
+
+    ''' <summary>Tipo de servicio SUME de las ordenes de compra (ordenes de beneficio).</summary>
+    Public Shared ReadOnly Property TipoServicioSumeOrden() As Integer
+        Get
+            Return CInt(Val(modEntities.parametro.GetValor(P_SUME_TIPO_SERVICIO_ORDEN, "2", "Tipo de servicio SUME para ordenes de compra (ordenes de beneficio).")))
         End Get
     End Property
 
