@@ -1,0 +1,19 @@
+#!/usr/bin/env bash
+# Builds the module and runs its tests: ./test.sh
+# Installs what is missing (mono-complete, xvfb, mariadb-server), starts a throwaway MariaDB on
+# 127.0.0.1:3308 with db/schema.sql, and runs the xunit tests under Xvfb. The tests start the
+# ECOM portal stand-in themselves, on a free loopback port.
+set -euo pipefail
+cd "$(dirname "$0")"
+faltan=()
+command -v mono >/dev/null || faltan+=(mono-complete)
+command -v mariadbd >/dev/null || faltan+=(mariadb-server)
+command -v xvfb-run >/dev/null || faltan+=(xvfb xauth)
+if [ ${#faltan[@]} -gt 0 ]; then
+  apt-get update -qq && DEBIAN_FRONTEND=noninteractive apt-get install -y -qq "${faltan[@]}" >/dev/null
+fi
+datos=$(mktemp -d)
+trap 'kill $(cat "$datos/mysqld.pid" 2>/dev/null) 2>/dev/null || true; rm -rf "$datos"' EXIT
+bash db/iniciar.sh "$datos" 3308
+export MODECOM_TEST_DB="Server=127.0.0.1;Port=3308;Database=modecom;Uid=modecom;Pwd=modecom;CharSet=utf8mb4;SslMode=None"
+xvfb-run -a dotnet test tests/modEcom.Tests.vbproj "$@"
