@@ -7,10 +7,10 @@ Public Class ArranqueTests
         Using frm As New FrmEnvioMasivoEcom
             frm.Show()
             Application.DoEvents()
-            Dim aviso = Dialogos.Control(Of Label)(frm, "lblAvisoParametro")
+            Dim aviso = frm.lblAvisoParametro
             Assert.True(aviso.Visible)
             Assert.StartsWith("USA_ECOM está apagado", aviso.Text)
-            Assert.Equal(0, Dialogos.Control(Of DataGridView)(frm, "dgvOperaciones").Rows.Count)
+            Assert.Equal(0, frm.dgvOperaciones.Rows.Count)
         End Using
     End Sub
 
@@ -36,9 +36,9 @@ Public Class ArranqueTests
         Using dlg As New DlgCredencialesEcom
             dlg.Show()
             Application.DoEvents()
-            Assert.Equal("http://127.0.0.1:8089", Dialogos.Control(Of TextBox)(dlg, "txtUrl").Text)
-            Assert.Equal("clave secreta", Dialogos.Control(Of TextBox)(dlg, "txtClave").Text)
-            Assert.True(Dialogos.Control(Of CheckBox)(dlg, "chkAutomatica").Checked)
+            Assert.Equal("http://127.0.0.1:8089", dlg.txtUrl.Text)
+            Assert.Equal("clave secreta", dlg.txtClave.Text)
+            Assert.True(dlg.chkAutomatica.Checked)
         End Using
     End Sub
 

@@ -21,7 +21,7 @@ Public Class Dialogos
 
     Private Sub Revisar(sender As Object, e As EventArgs)
         For Each f In Application.OpenForms.Cast(Of Form).ToList
-            If _Vistos.Contains(f) OrElse Not f.Visible Then Continue For
+            If _Vistos.Contains(f) OrElse Not f.Visible OrElse Not f.Modal Then Continue For
             _Vistos.Add(f)
             Dim campo = f.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
             Textos.Add(f.Text & ": " & If(campo Is Nothing, String.Join(" ", Todos(f).OfType(Of TextBox).Select(Function(t) t.Text)), CStr(campo.GetValue(f))))
@@ -44,11 +44,6 @@ Public Class Dialogos
 
     Private Shared Function Todos(c As Control) As IEnumerable(Of Control)
         Return c.Controls.Cast(Of Control).SelectMany(Function(h) {h}.Concat(Todos(h)))
-    End Function
-
-    ''' <summary>El control del formulario con ese nombre.</summary>
-    Public Shared Function Control(Of T As Control)(f As Form, nombre As String) As T
-        Return CType(f.Controls.Find(nombre, True).First, T)
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose

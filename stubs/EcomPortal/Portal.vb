@@ -192,14 +192,10 @@ Public Class Portal
             Case "p051_01.asp"
                 Dim sb As New StringBuilder
                 For Each ag In _Agentes.FindAll(Function(a) a.Dni = Num(f("Param01")))
-                    sb.Append("<p>Jurisdicci&oacute;n " & ag.Jurisdiccion & " - " & Html(ag.NombreJurisdiccion) & "</p><p>Cupo disponible a la fecha: " & Importe(ag.Sueldo * 0.5D) & "</p><table>")
                     Dim mes = New Date(Date.Today.Year, Date.Today.Month, 1)
-                    For i = 0 To 11
-                        Dim m = mes.AddMonths(i)
-                        Dim subtotal = _Operaciones.Where(Function(o) o.Dni = ag.Dni AndAlso o.Jurisdiccion = ag.Jurisdiccion AndAlso CuotaEnMes(o, m)).Sum(Function(o) o.Cuota)
-                        sb.Append("<tr><td>Sub Total de " & m.ToString("MMMM", AR) & " del " & m.Year & "</td><td>" & Importe(subtotal) & "</td></tr>")
-                    Next
-                    sb.Append("</table>")
+                    Dim subtotal = _Operaciones.Where(Function(o) o.Dni = ag.Dni AndAlso o.Jurisdiccion = ag.Jurisdiccion AndAlso CuotaEnMes(o, mes)).Sum(Function(o) o.Cuota)
+                    sb.Append("<p>Jurisdicci&oacute;n " & ag.Jurisdiccion & " - " & Html(ag.NombreJurisdiccion) & "</p><p>Cupo disponible a la fecha: " & Importe(ag.Sueldo * 0.5D) & "</p>" &
+                              "<p>Sub Total de " & mes.ToString("MMMM", AR) & " del " & mes.Year & ": " & Importe(subtotal) & "</p>")
                 Next
                 Return Pagina(sb.ToString)
         End Select
@@ -277,7 +273,7 @@ Public Class Portal
     End Sub
 
     Private Shared Function Pagina(cuerpo As String) As String
-        Return "<html><head><title>ECOM Chaco - Mutuales</title></head><body>" & cuerpo & "</body></html>"
+        Return "<html><body>" & cuerpo & "</body></html>"
     End Function
 
     Private Shared Function Fila(ParamArray celdas() As Object) As String
