@@ -196,24 +196,12 @@ Public Class ColaTests
         Assert.Contains("VEREDICTO: se puede informar.", diag)
         Assert.Equal(1L, CLng(Sql("SELECT COUNT(*) FROM ecom_alta")))
 
-        Using frm As New FrmEnvioMasivoEcom, dlg As New Dialogos(Escribir("abc"), Dialogos.Boton("OK"))
+        Using frm As New FrmEnvioMasivoEcom, dlg As New Dialogos(SumeTests.Escribir("abc"), Dialogos.Boton("OK"))
             frm.Show()
             frm.mnuRevisarFactura.PerformClick()
             Assert.Contains("Ingresá el id numérico de la factura.", dlg.Textos.Last)
         End Using
     End Sub
-
-    Private Shared Function Escribir(texto As String) As Action(Of Form)
-        Return Sub(f)
-                   Dim caja = Todos(f).OfType(Of TextBox).First
-                   caja.Text = texto
-                   Dialogos.Boton("OK")(f)
-               End Sub
-    End Function
-
-    Private Shared Function Todos(c As Control) As IEnumerable(Of Control)
-        Return c.Controls.Cast(Of Control).SelectMany(Function(h) {h}.Concat(Todos(h)))
-    End Function
 
     <Fact>
     Public Sub CargadaAManoYVolverAPendiente()
