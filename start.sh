@@ -11,6 +11,8 @@ command -v xvfb-run >/dev/null || faltan+=(xvfb xauth)
 if [ ${#faltan[@]} -gt 0 ]; then
   apt-get update -qq && DEBIAN_FRONTEND=noninteractive apt-get install -y -qq "${faltan[@]}" >/dev/null
 fi
+# The module is written for Argentina: amounts and dates in its culture.
+export LANG=es_AR.UTF-8
 dotnet build -nologo -v q src/modEcom.vbproj >/dev/null
 dotnet build -nologo -v q stubs/EcomPortal/EcomPortal.vbproj >/dev/null
 bash db/iniciar.sh .data/mariadb 3307
