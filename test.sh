@@ -1,7 +1,7 @@
 #!/usr/bin/env bash
 # Builds the module and runs its tests: ./test.sh
 # Installs what is missing (mono-complete, xvfb, mariadb-server), starts a throwaway MariaDB on
-# 127.0.0.1:3308 with db/schema.sql, and runs the xunit tests under Xvfb. The tests start the
+# 127.0.0.1 (port 3308, or the next free one) with db/schema.sql, and runs the xunit tests under Xvfb. The tests start the
 # ECOM portal stand-in themselves, on a free loopback port.
 set -euo pipefail
 cd "$(dirname "$0")"
@@ -14,6 +14,8 @@ if [ ${#faltan[@]} -gt 0 ]; then
 fi
 datos=$(mktemp -d)
 trap 'kill $(cat "$datos/mysqld.pid" 2>/dev/null) 2>/dev/null || true; rm -rf "$datos"' EXIT
-bash db/iniciar.sh "$datos" 3308
-export MODECOM_TEST_DB="Server=127.0.0.1;Port=3308;Database=modecom;Uid=modecom;Pwd=modecom;CharSet=utf8mb4;SslMode=None"
+puerto=3308
+while (exec 3<>"/dev/tcp/127.0.0.1/$puerto") 2>/dev/null; do puerto=$((puerto + 1)); done
+bash db/iniciar.sh "$datos" "$puerto"
+export MODECOM_TEST_DB="Server=127.0.0.1;Port=$puerto;Database=modecom;Uid=modecom;Pwd=modecom;CharSet=utf8mb4;SslMode=None"
 xvfb-run -a dotnet test tests/modEcom.Tests.vbproj "$@"

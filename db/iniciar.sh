@@ -18,6 +18,7 @@ if ! mariadb-admin --no-defaults --socket="$datos/mysqld.sock" -uroot ping >/dev
     mariadb-admin --no-defaults --socket="$datos/mysqld.sock" -uroot ping >/dev/null 2>&1 && break
     sleep 0.5
   done
+  mariadb-admin --no-defaults --socket="$datos/mysqld.sock" -uroot ping >/dev/null 2>&1 || { tail -5 "$datos/mariadb.log" >&2; exit 1; }
 fi
 if [ "$nuevo" = 1 ]; then
   mariadb --no-defaults --socket="$datos/mysqld.sock" -uroot <<SQL
