@@ -4,19 +4,13 @@
 # the first time); the ECOM portal stand-in (stubs/EcomPortal) runs on 127.0.0.1:8089.
 set -euo pipefail
 cd "$(dirname "$0")"
-faltan=()
-command -v mono >/dev/null || faltan+=(mono-complete)
-command -v mariadbd >/dev/null || faltan+=(mariadb-server)
-command -v xvfb-run >/dev/null || faltan+=(xvfb xauth)
-if [ ${#faltan[@]} -gt 0 ]; then
-  apt-get update -qq && DEBIAN_FRONTEND=noninteractive apt-get install -y -qq "${faltan[@]}" >/dev/null
-fi
+bash instalar.sh
 # The module is written for Argentina: amounts and dates in its culture.
 export LANG=es_AR.UTF-8
 dotnet build -nologo -v q src/modEcom.vbproj >/dev/null
 dotnet build -nologo -v q stubs/EcomPortal/EcomPortal.vbproj >/dev/null
 bash db/iniciar.sh .data/mariadb 3307
-if ! curl -s -o /dev/null http://127.0.0.1:8089/control; then
+if ! (exec 3<>/dev/tcp/127.0.0.1/8089) 2>/dev/null; then
   nohup mono stubs/EcomPortal/bin/Debug/net48/EcomPortal.exe --puerto 8089 --usuario OPERADOR --clave CLAVE --asociacion 92 >.data/portal.log 2>&1 &
   sleep 2
 fi

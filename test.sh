@@ -1,17 +1,11 @@
 #!/usr/bin/env bash
 # Builds the module and runs its tests: ./test.sh
-# Installs what is missing (mono-complete, xvfb, mariadb-server), starts a throwaway MariaDB on
-# 127.0.0.1 (port 3308, or the next free one) with db/schema.sql, and runs the xunit tests under Xvfb. The tests start the
+# Installs what is missing (instalar.sh), starts a throwaway MariaDB on 127.0.0.1 (port 3308, or
+# the next free one) with db/schema.sql, and runs the xunit tests under Xvfb. The tests start the
 # ECOM portal stand-in themselves, on a free loopback port.
 set -euo pipefail
 cd "$(dirname "$0")"
-faltan=()
-command -v mono >/dev/null || faltan+=(mono-complete)
-command -v mariadbd >/dev/null || faltan+=(mariadb-server)
-command -v xvfb-run >/dev/null || faltan+=(xvfb xauth)
-if [ ${#faltan[@]} -gt 0 ]; then
-  apt-get update -qq && DEBIAN_FRONTEND=noninteractive apt-get install -y -qq "${faltan[@]}" >/dev/null
-fi
+bash instalar.sh
 datos=$(mktemp -d)
 trap 'kill $(cat "$datos/mysqld.pid" 2>/dev/null) 2>/dev/null || true; rm -rf "$datos"' EXIT
 puerto=3308
