@@ -8,9 +8,9 @@ Public Class ClsArchivoProcesado
     Public Property tipo As String = ""
     Public Property archivo As String = ""
     Public Property id As Integer
-    Public ReadOnly Property Lineas As New List(Of Linea)
+    Private ReadOnly Property Lineas As New List(Of Linea)
 
-    Public Class Linea
+    Private Class Linea
         Public Property cliente_id As Integer
         Public Property correcto As Boolean
         Public Property importe As Decimal

@@ -3,8 +3,8 @@
 ''' </summary>
 Public Class ClsEstilo
 
-    Public Shared ReadOnly Fondo As Color = Color.WhiteSmoke
-    Public Shared ReadOnly FondoAlterno As Color = Color.AliceBlue
+    Private Shared ReadOnly Fondo As Color = Color.WhiteSmoke
+    Private Shared ReadOnly FondoAlterno As Color = Color.AliceBlue
 
     Public Shared Sub AplicarEstilo(form As Form, sesion As modEntities.ClsVariablesSesion)
         form.Font = New Font("Tahoma", 8.25F)

@@ -37,7 +37,7 @@ Public Module FuncUtiles
         End Using
     End Sub
 
-    Public Sub GrabarCsv(dgv As DataGridView, ruta As String)
+    Private Sub GrabarCsv(dgv As DataGridView, ruta As String)
         Dim columnas = dgv.Columns.Cast(Of DataGridViewColumn).Where(Function(c) c.Visible).OrderBy(Function(c) c.DisplayIndex).ToList
         Dim sb As New StringBuilder
         sb.AppendLine(String.Join(";", columnas.Select(Function(c) Campo(c.HeaderText))))
