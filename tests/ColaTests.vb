@@ -196,7 +196,7 @@ Public Class ColaTests
         Assert.Contains("VEREDICTO: se puede informar.", diag)
         Assert.Equal(1L, CLng(Sql("SELECT COUNT(*) FROM ecom_alta")))
 
-        Using frm As New FrmEnvioMasivoEcom, dlg As New Dialogos(SumeTests.Escribir("abc"), Dialogos.Boton("OK"))
+        Using frm As New FrmEnvioMasivoEcom, dlg As New Dialogos(Dialogos.Escribir("abc"), Dialogos.Boton("OK"))
             frm.Show()
             frm.mnuRevisarFactura.PerformClick()
             Assert.Contains("Ingresá el id numérico de la factura.", dlg.Textos.Last)

@@ -42,6 +42,14 @@ Public Class Dialogos
                End Sub
     End Function
 
+    ''' <summary>Escribe en la caja de texto del dialogo (InputBox) y lo acepta.</summary>
+    Public Shared Function Escribir(texto As String) As Action(Of Form)
+        Return Sub(f)
+                   Todos(f).OfType(Of TextBox).First.Text = texto
+                   Boton("OK")(f)
+               End Sub
+    End Function
+
     Private Shared Function Todos(c As Control) As IEnumerable(Of Control)
         Return c.Controls.Cast(Of Control).SelectMany(Function(h) {h}.Concat(Todos(h)))
     End Function

@@ -17,14 +17,13 @@ Public Class ProcesoTests
             cuenta, debe, haber, entidadId, Date.Today.AddDays(-10), comprobante)
     End Sub
 
-    Private Function Importar(frm As FrmProcesoEcom) As Dialogos
+    Private Sub Importar(frm As FrmProcesoEcom)
         File.WriteAllLines(_Ruta, {Linea(20111222, "GOMEZ JUAN", 500D, 1000D), Linea(27333444, "LOPEZ MARIA", 0D, 800D), Linea(5666777, "PEREZ ROBERTO", 150.25D, 0D)})
-        Dim dlg As New Dialogos(Dialogos.Archivo(_Ruta))
-        frm.Show()
-        frm.btnSeleArchivo.PerformClick()
-        dlg.Dispose()
-        Return dlg
-    End Function
+        Using dlg As New Dialogos(Dialogos.Archivo(_Ruta))
+            frm.Show()
+            frm.btnSeleArchivo.PerformClick()
+        End Using
+    End Sub
 
     <Fact>
     Public Sub SeleccionarArchivoMuestraLosTotalesYMarcaLosSociosNoEncontrados()

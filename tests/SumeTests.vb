@@ -128,7 +128,7 @@ Public Class SumeTests
         ClsSumeArchivo.CerrarLineaAbierta(ops(2).id, "Vuelta a pendiente")
         Assert.Equal(2, ClsSumeArchivo.ArchivosSinResolver()(Path.GetFileName(_Ruta)))
 
-        Using frm As New FrmEnvioMasivoEcom, dlg As New Dialogos(Escribir("1"), Dialogos.Boton("Yes"), Dialogos.Boton("OK"))
+        Using frm As New FrmEnvioMasivoEcom, dlg As New Dialogos(Dialogos.Escribir("1"), Dialogos.Boton("Yes"), Dialogos.Boton("OK"))
             frm.Show()
             frm.mnuSumeConfirmar.PerformClick()
             Assert.Contains("2 operación/es quedaron ENVIADA.", dlg.Textos.Last)
@@ -137,14 +137,6 @@ Public Class SumeTests
         Assert.Empty(ClsSumeArchivo.ArchivosSinResolver())
         File.Delete(_Ruta)
     End Sub
-
-    ''' <summary>Escribe en la caja de texto del dialogo (InputBox) y lo acepta.</summary>
-    Friend Shared Function Escribir(texto As String) As Action(Of Form)
-        Return Sub(f)
-                   f.Controls.Cast(Of Control).SelectMany(Function(c) {c}.Concat(c.Controls.Cast(Of Control))).OfType(Of TextBox).First.Text = texto
-                   Dialogos.Boton("OK")(f)
-               End Sub
-    End Function
 
     <Fact>
     Public Sub ElCuilSeValidaContraElDniYSuDigitoYSeCalculaConElPrefijoDelSexo()
