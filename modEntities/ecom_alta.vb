@@ -8,7 +8,7 @@ Imports System.Text.RegularExpressions
 Public Class ecom_alta
 
     ''' <summary>Codigos de tipo de documento de ECOM.</summary>
-    Private Shared ReadOnly TIPOS_DOC As New Dictionary(Of String, Integer) From {{"LE", 1}, {"LC", 2}, {"DNI", 3}}
+    Private Shared ReadOnly TIPOS_DOC As New Dictionary(Of String, Integer) From {{"DNI", 1}, {"LC", 2}, {"LE", 3}}
 
     Public Property id As Integer
     Public Property factura_id As Integer
@@ -57,7 +57,7 @@ Public Class ecom_alta
         End Get
     End Property
 
-    ''' <summary>Codigo ECOM del tipo de documento: LE 1, LC 2, DNI 3; 0 si no tiene.</summary>
+    ''' <summary>Codigo ECOM del tipo de documento: DNI 1, LC 2, LE 3; 0 si no tiene.</summary>
     Public Shared Function TipoDocEcom(tipoDocumento As String) As Integer
         Dim _Codigo As Integer = 0
         TIPOS_DOC.TryGetValue(If(tipoDocumento, "").Trim().ToUpper(), _Codigo)

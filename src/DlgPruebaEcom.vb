@@ -14,9 +14,9 @@ Public Class DlgPruebaEcom
         ClsEstilo.AplicarEstilo(Me, ClsVariablesSesion.Instancia)
 
         ' The key is the code sent as tipo_doc. DNI goes first so it is the default selection.
-        cboTipoDoc.Items.Add(New KeyValuePair(Of Integer, String)(3, "DNI"))
+        cboTipoDoc.Items.Add(New KeyValuePair(Of Integer, String)(1, "DNI"))
         cboTipoDoc.Items.Add(New KeyValuePair(Of Integer, String)(2, "LC"))
-        cboTipoDoc.Items.Add(New KeyValuePair(Of Integer, String)(1, "LE"))
+        cboTipoDoc.Items.Add(New KeyValuePair(Of Integer, String)(3, "LE"))
         cboTipoDoc.DisplayMember = "Value"
         cboTipoDoc.ValueMember = "Key"
         cboTipoDoc.SelectedIndex = 0

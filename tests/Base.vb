@@ -83,7 +83,7 @@ Public MustInherit Class Base
     Protected Shared Function Encolada(dni As Integer, comprobante As String, Optional cuota As Decimal = 1000D, Optional cuotas As Integer = 3,
                                        Optional jurisdiccion As String = "21", Optional estado As String = "PENDIENTE", Optional entidadId As Integer = 0,
                                        Optional descripcion As String = "FC001-1") As ecom_alta
-        Dim op As New ecom_alta With {.dni = dni, .tipo_doc = 3, .jurisdiccion = jurisdiccion, .nya = "AGENTE " & dni, .concepto = "001", .proveedor = "1234",
+        Dim op As New ecom_alta With {.dni = dni, .tipo_doc = 1, .jurisdiccion = jurisdiccion, .nya = "AGENTE " & dni, .concepto = "001", .proveedor = "1234",
                                       .comprobante = comprobante, .descripcion = descripcion, .nro_cuotas = cuotas, .entidad_id = entidadId,
                                       .vencimiento = ecom_alta.VencimientoEcom(Date.Today.AddMonths(1)), .estado = estado, .usuario_id = 2}
         ecom_alta.PartirImporte(cuota, op.entero, op.deci)

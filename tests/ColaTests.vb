@@ -32,7 +32,7 @@ Public Class ColaTests
         Dim op = Assert.Single(ecom_alta.FillListByFactura(fac.id, Conn))
         Assert.Equal("PENDIENTE", op.estado)
         Assert.Equal("DNI 20111222", op.v_Documento)
-        Assert.Equal(3, op.tipo_doc)
+        Assert.Equal(1, op.tipo_doc)
         Assert.Equal("21", op.jurisdiccion)
         Assert.Equal("GOMEZ JUAN", op.nya)
         Assert.Equal("001", op.concepto)

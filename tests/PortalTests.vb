@@ -77,7 +77,7 @@ Public Class PortalTests
         op.vencimiento = ecom_alta.VencimientoEcom(Date.Today)
         Assert.True(Cliente.AltaOperacion(op).Exito)
 
-        Dim cupo = Cliente.ObtenerCupo(DNI, 3, "21")
+        Dim cupo = Cliente.ObtenerCupo(DNI, 1, "21")
         Assert.Equal(ClsEcomWeb.OPC_RESUMEN, cupo.Origen)
         Assert.Equal(150000D, cupo.CupoTotal)
         Assert.Equal(1000D, cupo.SubtotalUsado)
@@ -86,7 +86,7 @@ Public Class PortalTests
         Assert.Equal("POLICIA DEL CHACO", cupo.JurisdiccionNombre)
 
         ControlPortal("/control?tabla_cupos=0")
-        cupo = Cliente.ObtenerCupo(DNI, 3, "21")
+        cupo = Cliente.ObtenerCupo(DNI, 1, "21")
         Assert.Equal(ClsEcomWeb.OPC_CUPO, cupo.Origen)
         Assert.Equal(150000D, cupo.CupoTotal)
         Assert.Equal(1000D, cupo.SubtotalUsado)
@@ -125,11 +125,11 @@ Public Class PortalTests
         Portal()
         Cliente.AltaOperacion(Encolada(DNI, "00003285"))
 
-        Dim desconocida = Cliente.BajaOperacion(DNI, 3, "21", "999")
+        Dim desconocida = Cliente.BajaOperacion(DNI, 1, "21", "999")
         Assert.False(desconocida.Exito)
         Assert.Equal("No se encontro en ECOM la operacion con comprobante 999 para dar de baja.", desconocida.Mensaje)
 
-        Dim baja = Cliente.BajaOperacion(DNI, 3, "21", "3285")
+        Dim baja = Cliente.BajaOperacion(DNI, 1, "21", "3285")
         Assert.True(baja.Exito, baja.Mensaje)
         Assert.Equal("", ControlPortal("/control/operaciones"))
     End Sub

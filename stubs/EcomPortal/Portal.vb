@@ -144,7 +144,7 @@ Public Class Portal
                 Return Pagina("<h3>" & Html(ag.Nombre) & "</h3><form name=""Form1"" method=""post"" action=""P008_01.asp"">" &
                               Oculto("Param01", ag.Dni) & Oculto("Param02", ag.TipoDoc) & Oculto("Param10", _Asociacion) & Oculto("cOpc", f("R1")) & "</form>")
             Case "p008_01.asp"
-                Dim ags = _Agentes.FindAll(Function(a) a.Dni = Num(f("Param01")))
+                Dim ags = AgentesDe(f)
                 If ags.Count = 0 Then Return Pagina("<p>El agente " & Html(f("Param01")) & " no existe en el padron.</p>")
                 Dim sb As New StringBuilder("<h3>" & Html(ags(0).Nombre) & " - Documento " & ags(0).Dni & "</h3><form name=""Form1"" method=""post"" action=""P008_02.asp"">")
                 For Each ag In ags
@@ -180,7 +180,7 @@ Public Class Portal
                 Dim sb As New StringBuilder("<h3>Resumen de cuenta del agente " & Html(f("Param01")) & "</h3>")
                 If _TablaCupos Then
                     sb.Append("<table class=""TablaCupos"">")
-                    For Each ag In _Agentes.FindAll(Function(a) a.Dni = Num(f("Param01")))
+                    For Each ag In AgentesDe(f)
                         Dim haber = ag.Sueldo * 0.5D, usado = Afectado(ag), disponible = haber - usado
                         sb.Append("<tr><td colspan=""3"">" & ag.Jurisdiccion & " - " & Html(ag.NombreJurisdiccion) & "</td></tr>")
                         sb.Append("<tr><td>Cupo Haber 50%</td><td>" & Importe(haber) & "</td></tr><tr><td>Cupo afectado</td><td>" & Importe(usado) & "</td></tr>")
@@ -191,7 +191,7 @@ Public Class Portal
                 Return Pagina(sb.ToString)
             Case "p051_01.asp"
                 Dim sb As New StringBuilder
-                For Each ag In _Agentes.FindAll(Function(a) a.Dni = Num(f("Param01")))
+                For Each ag In AgentesDe(f)
                     Dim mes = New Date(Date.Today.Year, Date.Today.Month, 1)
                     Dim subtotal = _Operaciones.Where(Function(o) o.Dni = ag.Dni AndAlso o.Jurisdiccion = ag.Jurisdiccion AndAlso CuotaEnMes(o, mes)).Sum(Function(o) o.Cuota)
                     sb.Append("<p>Jurisdicci&oacute;n " & ag.Jurisdiccion & " - " & Html(ag.NombreJurisdiccion) & "</p><p>Cupo disponible a la fecha: " & Importe(ag.Sueldo * 0.5D) & "</p>" &
@@ -222,6 +222,11 @@ Public Class Portal
         _Secuencia += 1
         _Operaciones.Add(New Operacion With {.Secuencia = _Secuencia, .Campos = f, .Dni = ag.Dni, .Jurisdiccion = ag.Jurisdiccion, .Vencimiento = vto, .Cuota = cuota, .Cuotas = cuotas})
         Return "La operacion fue grabada con el numero de secuencia " & _Secuencia & "."
+    End Function
+
+    ''' <summary>Las jurisdicciones del agente con el documento (Param01) y el tipo de documento (Param02) pedidos.</summary>
+    Private Function AgentesDe(f As Dictionary(Of String, String)) As List(Of Agente)
+        Return _Agentes.FindAll(Function(a) a.Dni = Num(f("Param01")) AndAlso a.TipoDoc = Num(f("Param02")))
     End Function
 
     Private Function Afectado(ag As Agente) As Decimal
