@@ -273,7 +273,7 @@ Partial Public Class ClsEcomWeb
     'Extrae el cupo disponible del HTML devuelto por P051_01 para la jurisdicción indicada
     Private Shared Function ExtraerCupo(html As String, jurisdiccion As String) As Decimal
         Dim norm = NormalizarTexto(html)
-        Dim mJur = Regex.Match(norm, "Jurisdicci[óo]n\s*" & Regex.Escape(jurisdiccion), RegexOptions.IgnoreCase)
+        Dim mJur = Regex.Match(norm, "Jurisdicci[óo]n\s*" & Regex.Escape(jurisdiccion) & "(?!\d)", RegexOptions.IgnoreCase)
         If Not mJur.Success Then Return 0D
         Dim bloque = norm.Substring(mJur.Index, Math.Min(9000, norm.Length - mJur.Index))
         Dim idx = bloque.IndexOf("Cupo disponible a", StringComparison.OrdinalIgnoreCase)
@@ -285,7 +285,7 @@ Partial Public Class ClsEcomWeb
     'Extrae el subtotal del mes indicado dentro del bloque de jurisdicción de P051_01
     Private Shared Function ExtraerSubtotalMes(html As String, jurisdiccion As String, mes As Integer, anio As Integer) As Decimal
         Dim norm = NormalizarTexto(html)
-        Dim mJur = Regex.Match(norm, "Jurisdicci[óo]n\s*" & Regex.Escape(jurisdiccion), RegexOptions.IgnoreCase)
+        Dim mJur = Regex.Match(norm, "Jurisdicci[óo]n\s*" & Regex.Escape(jurisdiccion) & "(?!\d)", RegexOptions.IgnoreCase)
         If Not mJur.Success Then Return 0D
         Dim bloque = norm.Substring(mJur.Index, Math.Min(20000, norm.Length - mJur.Index))
         'Se acota el bloque al siguiente "Jurisdicción N" para no mezclar con las demás jurisdicciones

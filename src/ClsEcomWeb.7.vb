@@ -744,7 +744,7 @@ Public Class ClsEcomWeb
     Private Shared Function ExtraerCupo(html As String, jurisdiccion As String) As Decimal
         Dim t As String = NormalizarTexto(html)
         Dim m As Match = Regex.Match(t,
-                    "Jurisdicci[óo]n\s*" & Regex.Escape(jurisdiccion),
+                    "Jurisdicci[óo]n\s*" & Regex.Escape(jurisdiccion) & "(?!\d)",
                     RegexOptions.IgnoreCase)
         If Not m.Success Then Return 0D
 
@@ -770,7 +770,7 @@ Public Class ClsEcomWeb
     Private Shared Function ExtraerSubtotalMes(html As String, jurisdiccion As String, mes As Integer, anio As Integer) As Decimal
         Dim t As String = NormalizarTexto(html)
         Dim m As Match = Regex.Match(t,
-                    "Jurisdicci[óo]n\s*" & Regex.Escape(jurisdiccion),
+                    "Jurisdicci[óo]n\s*" & Regex.Escape(jurisdiccion) & "(?!\d)",
                     RegexOptions.IgnoreCase)
         If Not m.Success Then Return 0D
 

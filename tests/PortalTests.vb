@@ -91,6 +91,11 @@ Public Class PortalTests
         Assert.Equal(150000D, cupo.CupoTotal)
         Assert.Equal(1000D, cupo.SubtotalUsado)
         Assert.Equal(148999D, cupo.CupoDisponible)
+
+        ' La jurisdiccion 2 del agente viene despues de la 21 en la pagina.
+        cupo = Cliente.ObtenerCupo(DNI, 1, "2")
+        Assert.Equal(50000D, cupo.CupoTotal)
+        Assert.Equal(0D, cupo.SubtotalUsado)
     End Sub
 
     <Fact>
