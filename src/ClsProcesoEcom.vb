@@ -39,50 +39,51 @@ Class ClsProcesoEcom
         file.FileName = ""
         If file.ShowDialog() = DialogResult.OK Then
 
-            Dim sr As New StreamReader(file.FileName, System.Text.Encoding.Default)
-            Dim linea As String
-            Dim read As String = ""
-            ' The text is read whole only to size the progress bar; records are read through sr.
-            linea = My.Computer.FileSystem.ReadAllText(file.FileName)
+            Using sr As New StreamReader(file.FileName, System.Text.Encoding.Default)
+                Dim linea As String
+                Dim read As String = ""
+                ' The text is read whole only to size the progress bar; records are read through sr.
+                linea = My.Computer.FileSystem.ReadAllText(file.FileName)
 
-            Archivo = ClsArchivoProcesado.Leer("ECOM", "DESCUENTO", file.FileName)
+                Archivo = ClsArchivoProcesado.Leer("ECOM", "DESCUENTO", file.FileName)
 
-            Progress.Minimum = 0
-            Progress.Value = 0
-            ' Maximum is the file's character count, but only line lengths are added below (no
-            ' line breaks), so the bar never reaches the end on its own; it is forced to 100%
-            ' afterwards.
-            Progress.Maximum = linea.Length
-            lstArchivoEcom = Nothing
+                Progress.Minimum = 0
+                Progress.Value = 0
+                ' Maximum is the file's character count, but only line lengths are added below (no
+                ' line breaks), so the bar never reaches the end on its own; it is forced to 100%
+                ' afterwards.
+                Progress.Maximum = linea.Length
+                lstArchivoEcom = Nothing
 
-            ' read starts as "" so the loop is entered; that first pass adds nothing, and the loop
-            ' ends when ReadLine returns Nothing at end of file. Blank lines are skipped.
-            Do While read IsNot Nothing
-                Dim obj As New ArchivoEcom
-                If read.Length > 0 Then
-                    ' Fixed-width record of at least 85 characters; a shorter non-empty line makes
-                    ' Substring throw and stops the import.
-                    obj.jurisdiccion = CInt(read.Substring(0, 2))
-                    obj.clave_pres = read.Substring(2, 15)
-                    obj.nombre = read.Substring(17, 23)
-                    obj.tipo_doc = CInt(read.Substring(40, 1))
-                    obj.documento = CInt(read.Substring(41, 8))
-                    ' Amounts come in cents, e.g. "00012345" becomes 123.45.
-                    obj.cuota_soc = CDec(read.Substring(49, 8))
-                    obj.cuota_soc = obj.cuota_soc / 100
-                    obj.signo = CInt(read.Substring(57, 1))
-                    obj.importe_servicio = CDec(read.Substring(58, 12))
-                    obj.importe_servicio = obj.importe_servicio / 100
-                    obj.asociacion = CInt(read.Substring(70, 3))
-                    obj.relleno = read.Substring(73, 11)
-                    obj.situ_revis = read.Substring(84, 1)
-                    lstArchivoEcom.Add(obj)
-                    Progress.Value += read.Length
-                    Lba.Text = CStr(Math.Round(((Progress.Value * 100) / Progress.Maximum), 2)) & "%"
-                    Application.DoEvents()
-                End If
-                read = sr.ReadLine()
-            Loop
+                ' read starts as "" so the loop is entered; that first pass adds nothing, and the loop
+                ' ends when ReadLine returns Nothing at end of file. Blank lines are skipped.
+                Do While read IsNot Nothing
+                    Dim obj As New ArchivoEcom
+                    If read.Length > 0 Then
+                        ' Fixed-width record of at least 85 characters; a shorter non-empty line makes
+                        ' Substring throw and stops the import.
+                        obj.jurisdiccion = CInt(read.Substring(0, 2))
+                        obj.clave_pres = read.Substring(2, 15)
+                        obj.nombre = read.Substring(17, 23)
+                        obj.tipo_doc = CInt(read.Substring(40, 1))
+                        obj.documento = CInt(read.Substring(41, 8))
+                        ' Amounts come in cents, e.g. "00012345" becomes 123.45.
+                        obj.cuota_soc = CDec(read.Substring(49, 8))
+                        obj.cuota_soc = obj.cuota_soc / 100
+                        obj.signo = CInt(read.Substring(57, 1))
+                        obj.importe_servicio = CDec(read.Substring(58, 12))
+                        obj.importe_servicio = obj.importe_servicio / 100
+                        obj.asociacion = CInt(read.Substring(70, 3))
+                        obj.relleno = read.Substring(73, 11)
+                        obj.situ_revis = read.Substring(84, 1)
+                        lstArchivoEcom.Add(obj)
+                        Progress.Value += read.Length
+                        Lba.Text = CStr(Math.Round(((Progress.Value * 100) / Progress.Maximum), 2)) & "%"
+                        Application.DoEvents()
+                    End If
+                    read = sr.ReadLine()
+                Loop
+            End Using
 
 
             Dim lstCli = New List(Of cliente)

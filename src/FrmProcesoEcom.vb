@@ -19,6 +19,8 @@ Public Class FrmProcesoEcom
 
     Private Sub btnSeleArchivo_Click(sender As Object, e As EventArgs) Handles btnSeleArchivo.Click
         lblError.Text = ""
+        ' Only ActualizarDatos enables Guardar again, once every member of the list is found.
+        btnAceptar.Enabled = False
         Dim clsl As New modFunciones.ClsLayout
         
         Try

@@ -23,46 +23,47 @@ Class ClsProcesoEcom
         Dialog.Filter = "Archivos soportados|*.txt;*.txt;"
         Dialog.FileName = ""
         If Dialog.ShowDialog() = Windows.Forms.DialogResult.OK Then
-            Dim sr As New IO.StreamReader(Dialog.FileName, System.Text.Encoding.Default)
-            Dim Linea As String = ""
-            Dim Texto = My.Computer.FileSystem.ReadAllText(Dialog.FileName)
-            Progress.Minimum = 0
-            Progress.Value = 0
-            ' The maximum is the file's character count, but each line adds its length without the
-            ' line break, so the bar stays below full until it is set to the maximum after the
-            ' loop.
-            Progress.Maximum = Texto.Length
-            ' Setting Nothing makes the getter create a new empty list, so a new import replaces
-            ' the previous one instead of adding to it.
-            lstArchivoEcom = Nothing
-            ' Linea starts as "" so the first pass only reaches ReadLine; the length check also
-            ' skips blank lines.
-            Do While Linea IsNot Nothing
-                Dim v_ArchivoEcom As New ArchivoEcom
-                If Linea.Length > 0 Then
-                    ' Fixed-width layout: every non-blank line must be at least 85 characters, or
-                    ' Substring throws.
-                    v_ArchivoEcom.jurisdiccion = Linea.Substring(0, 2)
-                    v_ArchivoEcom.clave_pres = Linea.Substring(2, 15)
-                    v_ArchivoEcom.nombre = Linea.Substring(17, 23)
-                    v_ArchivoEcom.tipo_doc = Linea.Substring(40, 1)
-                    v_ArchivoEcom.documento = Linea.Substring(41, 8)
-                    v_ArchivoEcom.cuota_soc = Linea.Substring(49, 8)
-                    ' Amounts carry two implied decimals, e.g. "00012345" becomes 123.45.
-                    v_ArchivoEcom.cuota_soc = v_ArchivoEcom.cuota_soc / 100
-                    v_ArchivoEcom.signo = Linea.Substring(57, 1)
-                    v_ArchivoEcom.importe_servicio = Linea.Substring(58, 12)
-                    v_ArchivoEcom.importe_servicio = v_ArchivoEcom.importe_servicio / 100
-                    v_ArchivoEcom.asociacion = Linea.Substring(70, 3)
-                    v_ArchivoEcom.relleno = Linea.Substring(73, 11)
-                    v_ArchivoEcom.situ_revis = Linea.Substring(84, 1)
-                    lstArchivoEcom.Add(v_ArchivoEcom)
-                    Progress.Value += Linea.Length
-                    Lba.Text = Math.Round((Progress.Value * 100) / Progress.Maximum, 2) & "%"
-                    Application.DoEvents()
-                End If
-                Linea = sr.ReadLine
-            Loop
+            Using sr As New IO.StreamReader(Dialog.FileName, System.Text.Encoding.Default)
+                Dim Linea As String = ""
+                Dim Texto = My.Computer.FileSystem.ReadAllText(Dialog.FileName)
+                Progress.Minimum = 0
+                Progress.Value = 0
+                ' The maximum is the file's character count, but each line adds its length without the
+                ' line break, so the bar stays below full until it is set to the maximum after the
+                ' loop.
+                Progress.Maximum = Texto.Length
+                ' Setting Nothing makes the getter create a new empty list, so a new import replaces
+                ' the previous one instead of adding to it.
+                lstArchivoEcom = Nothing
+                ' Linea starts as "" so the first pass only reaches ReadLine; the length check also
+                ' skips blank lines.
+                Do While Linea IsNot Nothing
+                    Dim v_ArchivoEcom As New ArchivoEcom
+                    If Linea.Length > 0 Then
+                        ' Fixed-width layout: every non-blank line must be at least 85 characters, or
+                        ' Substring throws.
+                        v_ArchivoEcom.jurisdiccion = Linea.Substring(0, 2)
+                        v_ArchivoEcom.clave_pres = Linea.Substring(2, 15)
+                        v_ArchivoEcom.nombre = Linea.Substring(17, 23)
+                        v_ArchivoEcom.tipo_doc = Linea.Substring(40, 1)
+                        v_ArchivoEcom.documento = Linea.Substring(41, 8)
+                        v_ArchivoEcom.cuota_soc = Linea.Substring(49, 8)
+                        ' Amounts carry two implied decimals, e.g. "00012345" becomes 123.45.
+                        v_ArchivoEcom.cuota_soc = v_ArchivoEcom.cuota_soc / 100
+                        v_ArchivoEcom.signo = Linea.Substring(57, 1)
+                        v_ArchivoEcom.importe_servicio = Linea.Substring(58, 12)
+                        v_ArchivoEcom.importe_servicio = v_ArchivoEcom.importe_servicio / 100
+                        v_ArchivoEcom.asociacion = Linea.Substring(70, 3)
+                        v_ArchivoEcom.relleno = Linea.Substring(73, 11)
+                        v_ArchivoEcom.situ_revis = Linea.Substring(84, 1)
+                        lstArchivoEcom.Add(v_ArchivoEcom)
+                        Progress.Value += Linea.Length
+                        Lba.Text = Math.Round((Progress.Value * 100) / Progress.Maximum, 2) & "%"
+                        Application.DoEvents()
+                    End If
+                    Linea = sr.ReadLine
+                Loop
+            End Using
 
             Dim lstCliente = New List(Of cliente)
             ' One query for all distinct documents, instead of a separate lookup for each record.

@@ -54,6 +54,10 @@ Public Class ProcesoTests
             Assert.Equal(2, frm.dgvDescEcom.Rows.Count)
             Assert.Equal("El archivo se procesó con éxito.", frm.lblError.Text)
             Assert.True(frm.btnAceptar.Enabled)
+
+            ' Otro archivo con socios no encontrados no se puede guardar.
+            Importar(frm)
+            Assert.False(frm.btnAceptar.Enabled)
         End Using
         File.Delete(_Ruta)
     End Sub
