@@ -52,6 +52,7 @@ Partial Public Class ClsEcomWeb
             Dim form = doc.DocumentNode.SelectSingleNode("//form[@name='Forma1']")
             If form Is Nothing Then
                 _logueado = False
+                If EsServicioCaido(html) Then _servicioCaido = True
                 Return False
             End If
 
@@ -75,9 +76,13 @@ Partial Public Class ClsEcomWeb
             Dim resp = Post(accion, dic, Ruta("login.asp"))
 
             _logueado = Not EsPaginaLogin(resp) AndAlso resp <> ""
+            'ECOM volvió a responder: deja de estar caído.
+            If _logueado Then _servicioCaido = False
             Return _logueado
         Catch ex As Exception
             _logueado = False
+            'Un timeout o una falla de red es ECOM que no responde, no un error de usuario o clave.
+            If TypeOf ex Is WebException Then _servicioCaido = True
             Return False
         End Try
     End Function
@@ -91,7 +96,7 @@ Partial Public Class ClsEcomWeb
                 'Se espera un momento y se reintenta una vez
                 System.Threading.Thread.Sleep(2000)
                 If Not Login() Then
-                    Throw New Exception("No se pudo iniciar sesion en ECOM. Verifique el usuario y la clave configurados.")
+                    Throw New Exception(If(_servicioCaido, "ECOM no responde. Intente mas tarde.", "No se pudo iniciar sesion en ECOM. Verifique el usuario y la clave configurados."))
                 End If
             End If
         End If
