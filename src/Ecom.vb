@@ -17,6 +17,7 @@ Public Class ecom
         Me.Usuario = Usuario
         Me.Clave = Clave
         Web.ScriptErrorsSuppressed = True
+        RemoveHandler Web.DocumentCompleted, AddressOf login_DocumentCompleted
         AddHandler Web.DocumentCompleted, AddressOf login_DocumentCompleted
         Web.Navigate("https://www.ecomchaco.com.ar/Mutuales/Mutuales.htm")
         ' Pumps the message loop so DocumentCompleted can run on this same UI thread while the
@@ -67,6 +68,7 @@ Public Class ecom
         Me.jurisdiccion = Juris
         Me.OpBaja = BajaOperacion
         Web.ScriptErrorsSuppressed = True
+        RemoveHandler Web.DocumentCompleted, AddressOf baja_DocumentCompleted
         AddHandler Web.DocumentCompleted, AddressOf baja_DocumentCompleted
         Web.Navigate("https://www.ecomchaco.com.ar/Mutuales/P009_02.asp")
         While Web.ReadyState <> WebBrowserReadyState.Complete

@@ -26,6 +26,7 @@ Public Class ecomchaco
     Public Property html As String
     Public Property htmlInterpretado As String
     Private _fechahoy As Date = Nothing
+    Private _cupoLeido As Boolean
 
 
     Public ReadOnly Property disponible_Al50 As Decimal
@@ -71,12 +72,13 @@ Public Class ecomchaco
         Me.Jurisdiccion = Me.Jurisdiccion.lstJurisdicciones.Find(Function(x) x.id = Jurisdiccion)
 
         Web.ScriptErrorsSuppressed = True
+        _cupoLeido = False
         Web.Navigate("https://www.ecomchaco.com.ar/Mutuales/Mutuales.htm")
 
-        ' Blocks the caller while pumping messages. DocumentCompleted runs on this thread only
-        ' through these DoEvents calls.
+        ' Blocks the caller while pumping messages, until the quota page (P010_01.asp) has been
+        ' read. DocumentCompleted runs on this thread only through these DoEvents calls.
         While True
-            If Web.ReadyState = WebBrowserReadyState.Complete Then
+            If Web.ReadyState = WebBrowserReadyState.Complete And _cupoLeido Then
                 Exit While
             End If
             Application.DoEvents()
@@ -111,6 +113,7 @@ Public Class ecomchaco
         End If
 
         If e.Url.ToString.EndsWith("P010_01.asp") Then
+            _cupoLeido = True
 
             'P005_02
             '  Activo siguiendo la secuencia utilizada en "P005_02" Carga del Nº de C.I.,
@@ -156,7 +159,7 @@ Public Class ecomchaco
                                 ' FechaHoy. A FechaHoy in January 2024 gives the prefix "2023", so
                                 ' "202345.678,90" captures "45.678,90" when '.' groups and ','
                                 ' marks decimals.
-                                vPattern = FechaHoy.AddMonths(-1).Year & "([0-9]{0,2}(" & Regex.Escape(groupSeparator) & "[0-9]{3})*(" & Regex.Escape(decimalSeparator) & "[0-9]{2}))"
+                                vPattern = FechaHoy.AddMonths(-1).Year & "([0-9]{0,3}(" & Regex.Escape(groupSeparator) & "[0-9]{3})*(" & Regex.Escape(decimalSeparator) & "[0-9]{2}))"
                             Else
                                 vPattern = FechaHoy.AddMonths(-1).Year & "([0-9]{0,2}([0-9]{3})*(" & Regex.Escape(decimalSeparator) & "[0-9]{2}))"
                             End If

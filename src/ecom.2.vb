@@ -15,8 +15,9 @@ Public Class ecom
         Me.Usuario = Usuario
         Me.Clave = Clave
         Web.ScriptErrorsSuppressed = True
-        ' The handler is never removed, so after several calls every handler fires on each page
-        ' load. Each one checks the URL and acts only on its own page.
+        ' The handler is attached once however many times this is called. Each handler checks the
+        ' URL and acts only on its own page.
+        RemoveHandler Web.DocumentCompleted, AddressOf login_DocumentCompleted
         AddHandler Web.DocumentCompleted, AddressOf login_DocumentCompleted
         Web.Navigate("https://www.ecomchaco.com.ar/Mutuales/Mutuales.htm")
         ' Blocks here, keeping the UI responsive, until the document reports Complete.
@@ -56,6 +57,7 @@ Public Class ecom
         Me.jurisdiccion = Juris
         Me.OpBaja = BajaOperacion
         Web.ScriptErrorsSuppressed = True
+        RemoveHandler Web.DocumentCompleted, AddressOf baja_DocumentCompleted
         AddHandler Web.DocumentCompleted, AddressOf baja_DocumentCompleted
         Web.Navigate("https://www.ecomchaco.com.ar/Mutuales/P009_02.asp")
         While Web.ReadyState <> WebBrowserReadyState.Complete

@@ -13,6 +13,7 @@ Public Class ecomchaco
 
     Public Property html As String
     Public Property htmlInterpretado As String
+    Private _cupoLeido As Boolean
     ''' <summary>
     ''' Worked example: a cupo_haber of 60000 with 20000 committed gives 60000 * 50 / 60 - 20000 =
     ''' 30000. The result goes negative when the committed amount exceeds the scaled quota.
@@ -55,8 +56,10 @@ Public Class ecomchaco
         ' vDescripComp from it.
         Me.Jurisdiccion = Me.Jurisdiccion.lstJurisdicciones.Find(Function(x) x.id = Jurisdiccion)
         Web.ScriptErrorsSuppressed = True
+        _cupoLeido = False
         Web.Navigate("https://www.ecomchaco.com.ar/Mutuales/Mutuales.htm")
-        While Web.ReadyState <> WebBrowserReadyState.Complete
+        ' Waits for the quota page (P010_01.asp), not just the first page, to be read.
+        While Web.ReadyState <> WebBrowserReadyState.Complete OrElse Not _cupoLeido
             Application.DoEvents()
         End While
     End Sub
@@ -82,6 +85,7 @@ Public Class ecomchaco
         End If
 
         If e.Url.ToString().EndsWith("P010_01.asp") Then
+            _cupoLeido = True
             Me.html = htmlWindow.Frames("Contenido").Document.All(0).InnerHtml
             Me.htmlInterpretado = htmlWindow.Frames("Contenido").Document.All(0).InnerText
 
@@ -104,7 +108,7 @@ Public Class ecomchaco
                                 ' The amount must follow the year digits directly. Example: with
                                 ' FechaHoy in January 2025, group "." and decimal ",", the text
                                 ' "202412.345,67" captures "12.345,67".
-                                patronhaber = FechaHoy.AddMonths(-1).Year & "([0-9]{0,2}(" & Regex.Escape(groupSeparator) & "[0-9]{3})*(" & Regex.Escape(decimalSeparator) & "[0-9]{2}))"
+                                patronhaber = FechaHoy.AddMonths(-1).Year & "([0-9]{0,3}(" & Regex.Escape(groupSeparator) & "[0-9]{3})*(" & Regex.Escape(decimalSeparator) & "[0-9]{2}))"
                             Else
                                 patronhaber = FechaHoy.AddMonths(-1).Year & "([0-9]{0,2}([0-9]{3})*(" & Regex.Escape(decimalSeparator) & "[0-9]{2}))"
                             End If
