@@ -211,7 +211,7 @@ Public Class ClsAltaEcom
             sb.AppendLine("  1er venc.    : " & vence.ToShortDateString)
             sb.AppendLine("  imp. cuota   : " & imp)
         Else
-            sb.AppendLine("Cuenta corriente: NO tiene pago en cta cte (pagos cargados: " & F.lst_Pago.Count & ")")
+            sb.AppendLine("Cuenta corriente: NO tiene pago en cta cte (pagos cargados: " & If(F.lst_Pago Is Nothing, 0, F.lst_Pago.Count) & ")")
         End If
         sb.AppendLine()
         Dim ExistentesDiag As List(Of ecom_alta) = ecom_alta.FillListByFactura(F.id, Conn)

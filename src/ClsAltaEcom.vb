@@ -254,7 +254,7 @@ Public Class ClsAltaEcom
             _Msg.AppendLine("  1er venc.    : " & _Venc.ToShortDateString)
             _Msg.AppendLine("  imp. cuota   : " & _Importe)
         Else
-            _Msg.AppendLine("Cuenta corriente: NO tiene pago en cta cte (pagos cargados: " & _Factura.lst_Pago.Count & ")")
+            _Msg.AppendLine("Cuenta corriente: NO tiene pago en cta cte (pagos cargados: " & If(_Factura.lst_Pago Is Nothing, 0, _Factura.lst_Pago.Count) & ")")
         End If
         _Msg.AppendLine()
 

@@ -184,10 +184,10 @@ Public Class ClsDevengamientos
             Dim cuota = (From vD In vDia.Group Let c = vD.cuota Select c).Max
             Dim vDiaPunt = vDiarios_PUN.FindAll(Function(x) x.entidad_id = vDia.entidad_id AndAlso x.comprobante = vDia.comprobante)
             Dim vFechaVencimiento As Date
-            If vente.Day <= LastDay(Nothing).Day Then
+            If vente.Day <= LastDay(fecha).Day Then
                 vFechaVencimiento = New Date(fecha.Year, fecha.Month, vente.Day)
             Else
-                vFechaVencimiento = New Date(fecha.Year, fecha.Month, LastDay(Nothing).Day)
+                vFechaVencimiento = New Date(fecha.Year, fecha.Month, LastDay(fecha).Day)
             End If
             ' Before this month's due day, look for a penalty after the previous month's due
             ' date; from the due day on, look for one on or after this month's. With due day

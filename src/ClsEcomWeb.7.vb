@@ -442,8 +442,9 @@ Public Class ClsEcomWeb
         d("Param02") = tipoDoc.ToString              ' tipo doc
         d("Param03") = jurisdiccion
         d("Param10") = _asociacion                 ' asociacion
+        d("cOpc") = OPC_BAJA                    ' opcion (P009)
         ' The raw HTML is returned without checking for a login or service-down page.
-        Return Post(Ruta("P008_01.asp"), d)
+        Return Post(Ruta("P009_02.asp"), d)
     End Function
 
 #Region "HTTP"

@@ -473,11 +473,15 @@ Public Class ClsSumeArchivo
 
         Dim tran = cn.BeginTransaction()
         Try
-            Using upd As New MySqlCommand("UPDATE ecom_sume_linea SET resultado=?resultado, respuesta=?respuesta, fecha_respuesta=NOW() WHERE id=?id", cn, tran)
+            Using upd As New MySqlCommand("UPDATE ecom_sume_linea SET resultado=?resultado, respuesta=?respuesta, fecha_respuesta=NOW() WHERE id=?id AND resultado=''", cn, tran)
                 upd.Parameters.AddWithValue("?resultado", If(aceptada, RESULTADO_ACEPTADA, RESULTADO_RECHAZADA))
                 upd.Parameters.AddWithValue("?respuesta", texto)
                 upd.Parameters.AddWithValue("?id", lineaId)
-                upd.ExecuteNonQuery()
+                ' Another import resolved the line since it was read: it counts as already processed.
+                If upd.ExecuteNonQuery() = 0 Then
+                    tran.Rollback()
+                    Return 0
+                End If
             End Using
 
             Dim op As New ecom_alta()

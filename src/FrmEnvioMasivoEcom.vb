@@ -32,9 +32,7 @@ Public Class FrmEnvioMasivoEcom
 
         'Vencimientos del mes en curso y los dos siguientes.
         dtpDesde.Value = New Date(Date.Today.Year, Date.Today.Month, 1)
-        ' AddMonths keeps the day number and clamps it to the target month's length, so the end is
-        ' two calendar months past the end returned for the current month.
-        dtpHasta.Value = getUltimoDiaDelMes(Date.Today).AddMonths(2)
+        dtpHasta.Value = getUltimoDiaDelMes(Date.Today.AddMonths(2))
         lblEstado.Text = ""
 
         ' Runs before Buscar so the warning shows even when the first load fails or comes back
