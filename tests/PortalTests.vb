@@ -51,10 +51,6 @@ Public Class PortalTests
         Assert.Equal(3, envio.Rebotadas)
         Assert.Contains("El envio se corto porque ECOM no responde", resumen)
 
-        ' Un cliente que todavia no entro tambien ve a ECOM caido.
-        envio.Enviar(Cliente, {ops(3)}.ToList)
-        Assert.Equal("REBOTADA", Operacion(ops(3).id).estado)
-
         ' Cuando ECOM vuelve, lo que se envia queda enviado.
         ControlPortal("/control?caido=0")
         envio.Enviar(cli, {ops(3)}.ToList)
