@@ -491,9 +491,9 @@ Public Class ClsAltaEcom
                 Return _Jur
             End If
 
-            Dim _HeaderList As List(Of cliente_asociado) = cliente_asociado.FillListByCliente(Ent.id, _Conexion)
-            If _HeaderList IsNot Nothing AndAlso _HeaderList.Count > 0 Then
-                Dim _Jur2 As String = ecom_alta.JurisdiccionEcom(_HeaderList(0).jurisdiccion)
+            Dim _Asociados As List(Of cliente_asociado) = cliente_asociado.FillListByCliente(Ent.id, _Conexion)
+            If _Asociados IsNot Nothing AndAlso _Asociados.Count > 0 Then
+                Dim _Jur2 As String = ecom_alta.JurisdiccionEcom(_Asociados(0).jurisdiccion)
                 If _Jur2 <> "" Then
                     Return _Jur2
                 End If

@@ -21,13 +21,13 @@ Partial Public Class ClsEcomWeb
             dic("Param03") = jurisdiccion
             dic("Param10") = Me._asociacion
             dic("cOpc") = OPC_BAJA
-            Dim s009 = Post(Ruta("P009_02.asp"), dic)
-            If EsPaginaLogin(s009) Then
-                If Reintentar(s009) Then Continue For
+            Dim sP009_02 = Post(Ruta("P009_02.asp"), dic)
+            If EsPaginaLogin(sP009_02) Then
+                If Reintentar(sP009_02) Then Continue For
                 Return ResultadoCaido()
             End If
 
-            Dim checkOp = BuscarCheckboxPorComprobante(s009, comprobante)
+            Dim checkOp = BuscarCheckboxPorComprobante(sP009_02, comprobante)
             If checkOp = "" Then Return New ClsEcomResultado(False, "No se encontro en ECOM la operacion con comprobante " & comprobante & " para dar de baja.")
 
             'P009_03.asp - Ejecuta la baja de la operación marcada
@@ -37,12 +37,12 @@ Partial Public Class ClsEcomWeb
             dic("txtnJur") = jurisdiccion
             dic("txtnAso") = Me._asociacion
             dic(checkOp) = "ON"
-            Dim s010 = Post(Ruta("P009_03.asp"), dic)
-            If PerdioCookie(s010) Then                ' sesión vencida: no se gestionó la baja, re-loguear y reintentar
-                If Reintentar(s010) Then Continue For
+            Dim sP009_03 = Post(Ruta("P009_03.asp"), dic)
+            If PerdioCookie(sP009_03) Then                ' sesión vencida: no se gestionó la baja, re-loguear y reintentar
+                If Reintentar(sP009_03) Then Continue For
                 Return ResultadoCaido()
             End If
-            Dim MsgEcom = ExtraerMensaje(s010)
+            Dim MsgEcom = ExtraerMensaje(sP009_03)
             Return New ClsEcomResultado(Not ContieneError(MsgEcom), If(MsgEcom = "", "Baja enviada. Verifique en ECOM.", MsgEcom))
         Next
         Return New ClsEcomResultado(False, "No se pudo dar de baja la operacion (sesion vencida o respuesta inesperada de ECOM).")

@@ -72,9 +72,9 @@ Partial Public Class ClsEcomWeb
             dic("Param02") = txtTDoc
             dic("Param10") = Me._asociacion
             dic("cOpc") = OPC_ALTA
-            Dim s007 = Post(Ruta("P008_01.asp"), dic)
-            If EsPaginaLogin(s007) Then
-                If Reintentar(s007) Then Continue For
+            Dim sP008_01 = Post(Ruta("P008_01.asp"), dic)
+            If EsPaginaLogin(sP008_01) Then
+                If Reintentar(sP008_01) Then Continue For
                 Return ResultadoCaido()
             End If
             If Sim IsNot Nothing Then Sim.Paso("P008_01", "OK")
@@ -86,9 +86,9 @@ Partial Public Class ClsEcomWeb
             dic("Param03") = txtnJuri
             dic("Param04") = Me._asociacion
             dic("Param10") = Asociacion
-            Dim s008 = Post(Ruta("P008_02.asp"), dic)
-            If EsPaginaLogin(s008) Then
-                If Reintentar(s008) Then Continue For
+            Dim sP008_02 = Post(Ruta("P008_02.asp"), dic)
+            If EsPaginaLogin(sP008_02) Then
+                If Reintentar(sP008_02) Then Continue For
                 Return ResultadoCaido()
             End If
             If Sim IsNot Nothing Then Sim.Paso("P008_02", "OK")
@@ -119,12 +119,12 @@ Partial Public Class ClsEcomWeb
                 Return New ClsEcomResultado(True, "Simulacion completa. Se llego hasta el paso de grabar sin confirmar la operacion.")
             End If
             'Grabamos
-            Dim s010 = Post(Ruta("P008_03.asp"), dic)
-            If PerdioCookie(s010) Then                ' sesión vencida: no se grabó, re-loguear y reintentar
-                If Reintentar(s010) Then Continue For
+            Dim sP008_03 = Post(Ruta("P008_03.asp"), dic)
+            If PerdioCookie(sP008_03) Then                ' sesión vencida: no se grabó, re-loguear y reintentar
+                If Reintentar(sP008_03) Then Continue For
                 Return ResultadoCaido()
             End If
-            Dim MsgEcom = ExtraerMensaje(s010)
+            Dim MsgEcom = ExtraerMensaje(sP008_03)
             Return New ClsEcomResultado(Not ContieneError(MsgEcom), If(MsgEcom = "", "Operacion enviada. Verifique en ECOM.", MsgEcom))
         Next
         Return New ClsEcomResultado(False, "No se pudo grabar la operacion (sesion vencida o respuesta inesperada de ECOM).")

@@ -40,10 +40,10 @@ Class ClsProcesoEcom
         If file.ShowDialog() = DialogResult.OK Then
 
             Using sr As New StreamReader(file.FileName, System.Text.Encoding.Default)
-                Dim linea As String
-                Dim read As String = ""
+                Dim texto As String
+                Dim linea As String = ""
                 ' The text is read whole only to size the progress bar; records are read through sr.
-                linea = My.Computer.FileSystem.ReadAllText(file.FileName)
+                texto = My.Computer.FileSystem.ReadAllText(file.FileName)
 
                 Archivo = ClsArchivoProcesado.Leer("ECOM", "DESCUENTO", file.FileName)
 
@@ -52,36 +52,36 @@ Class ClsProcesoEcom
                 ' Maximum is the file's character count, but only line lengths are added below (no
                 ' line breaks), so the bar never reaches the end on its own; it is forced to 100%
                 ' afterwards.
-                Progress.Maximum = linea.Length
+                Progress.Maximum = texto.Length
                 lstArchivoEcom = Nothing
 
-                ' read starts as "" so the loop is entered; that first pass adds nothing, and the loop
+                ' linea starts as "" so the loop is entered; that first pass adds nothing, and the loop
                 ' ends when ReadLine returns Nothing at end of file. Blank lines are skipped.
-                Do While read IsNot Nothing
+                Do While linea IsNot Nothing
                     Dim obj As New ArchivoEcom
-                    If read.Length > 0 Then
+                    If linea.Length > 0 Then
                         ' Fixed-width record of at least 85 characters; a shorter non-empty line makes
                         ' Substring throw and stops the import.
-                        obj.jurisdiccion = CInt(read.Substring(0, 2))
-                        obj.clave_pres = read.Substring(2, 15)
-                        obj.nombre = read.Substring(17, 23)
-                        obj.tipo_doc = CInt(read.Substring(40, 1))
-                        obj.documento = CInt(read.Substring(41, 8))
+                        obj.jurisdiccion = CInt(linea.Substring(0, 2))
+                        obj.clave_pres = linea.Substring(2, 15)
+                        obj.nombre = linea.Substring(17, 23)
+                        obj.tipo_doc = CInt(linea.Substring(40, 1))
+                        obj.documento = CInt(linea.Substring(41, 8))
                         ' Amounts come in cents, e.g. "00012345" becomes 123.45.
-                        obj.cuota_soc = CDec(read.Substring(49, 8))
+                        obj.cuota_soc = CDec(linea.Substring(49, 8))
                         obj.cuota_soc = obj.cuota_soc / 100
-                        obj.signo = CInt(read.Substring(57, 1))
-                        obj.importe_servicio = CDec(read.Substring(58, 12))
+                        obj.signo = CInt(linea.Substring(57, 1))
+                        obj.importe_servicio = CDec(linea.Substring(58, 12))
                         obj.importe_servicio = obj.importe_servicio / 100
-                        obj.asociacion = CInt(read.Substring(70, 3))
-                        obj.relleno = read.Substring(73, 11)
-                        obj.situ_revis = read.Substring(84, 1)
+                        obj.asociacion = CInt(linea.Substring(70, 3))
+                        obj.relleno = linea.Substring(73, 11)
+                        obj.situ_revis = linea.Substring(84, 1)
                         lstArchivoEcom.Add(obj)
-                        Progress.Value += read.Length
+                        Progress.Value += linea.Length
                         Lba.Text = CStr(Math.Round(((Progress.Value * 100) / Progress.Maximum), 2)) & "%"
                         Application.DoEvents()
                     End If
-                    read = sr.ReadLine()
+                    linea = sr.ReadLine()
                 Loop
             End Using
 
@@ -159,10 +159,10 @@ Class ClsProcesoEcom
 
                 ' Holds what is still owed on each debt. It is shared by the credit step and the
                 ' discount step, so the discount only pays what the credits left unpaid.
-                Dim Dictionary As New Dictionary(Of libro_diario, Decimal)
+                Dim Adeudado As New Dictionary(Of libro_diario, Decimal)
 
                 For Each Deb As libro_diario In Debes
-                    Dictionary(Deb) = Deb.v_Importe
+                    Adeudado(Deb) = Deb.v_Importe
                 Next
 
                 ' Existing credits are applied first. Example: credit -50 against debts of 30 and
@@ -171,7 +171,7 @@ Class ClsProcesoEcom
                     Dim DisponibleDelDebe As Decimal = -Hab.v_Importe
                     For Each Deb As libro_diario In Debes
                         If DisponibleDelDebe > 0 Then
-                            Dim AplicarEnDeb = Math.Min(Dictionary(Deb), DisponibleDelDebe)
+                            Dim AplicarEnDeb = Math.Min(Adeudado(Deb), DisponibleDelDebe)
                             If AplicarEnDeb > 0 Then
                                 ' The second process is created only when some credit is actually
                                 ' applied, and it refers to the main process id.
@@ -182,7 +182,7 @@ Class ClsProcesoEcom
                                     procSaldoAFavor.Insert(getConn, gettrn)
                                 End If
                                 diarioSaldosAFavor.Add(LineaCtaCte(procSaldoAFavor, Deb, 0, AplicarEnDeb))
-                                Dictionary(Deb) -= AplicarEnDeb
+                                Adeudado(Deb) -= AplicarEnDeb
                                 DisponibleDelDebe -= AplicarEnDeb
                             End If
                         Else
@@ -199,10 +199,10 @@ Class ClsProcesoEcom
                 ' over becomes a credit for the client.
                 For Each Deb As libro_diario In Debes
                     If Total > 0 Then
-                        Dim AplicarEnDeb = Math.Min(Dictionary(Deb), Total)
+                        Dim AplicarEnDeb = Math.Min(Adeudado(Deb), Total)
                         If AplicarEnDeb > 0 Then
                             lstLibroDiario.Add(LineaCtaCte(proceso, Deb, 0, AplicarEnDeb))
-                            Dictionary(Deb) -= AplicarEnDeb
+                            Adeudado(Deb) -= AplicarEnDeb
                             Total -= AplicarEnDeb
                         End If
                     Else

@@ -171,7 +171,7 @@ Public Class ecomchaco
                                 If IsNumeric(aMatch.Groups(1).Value) Then
                                     cupo_haber = aMatch.Groups(1).Value
                                 Else
-                                    cupo_haber = isDecimales(aMatch.Groups(1).Value)
+                                    cupo_haber = ParsearDecimal(aMatch.Groups(1).Value)
                                 End If
                             Next
                         End If
@@ -205,7 +205,7 @@ Public Class ecomchaco
                                     ' either way.
                                     Exit Sub
                                 Else
-                                    cupo_disponible = isDecimales(aMatch.Groups(1).Value)
+                                    cupo_disponible = ParsearDecimal(aMatch.Groups(1).Value)
                                 End If
                             Next
 
@@ -223,17 +223,17 @@ Public Class ecomchaco
     ''' digits follow the separator. For example, "1.234,567" with ',' as decimal separator becomes
     ''' "1234,56", which is 1234.56.
     ''' </summary>
-    Private Function isDecimales(Num As String) As Decimal
-        Dim isDoorDecimales As Integer
+    Private Function ParsearDecimal(Num As String) As Decimal
+        Dim cantDecimales As Integer
         Dim vNumero As String = ""
         For Each n As Char In Num
             If IsNumeric(n) Or n = decimalSeparator Then
                 vNumero &= n
                 If vNumero.Contains(decimalSeparator) Then
-                    If isDoorDecimales = 2 And IsNumeric(vNumero) Then
+                    If cantDecimales = 2 And IsNumeric(vNumero) Then
                         Return CDec((vNumero))
                     Else
-                        isDoorDecimales += 1
+                        cantDecimales += 1
                     End If
                 End If
             End If

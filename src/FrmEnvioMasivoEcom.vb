@@ -9,7 +9,7 @@ Public Class FrmEnvioMasivoEcom
     ''' Holds the loaded list and the counters and Cortado flag left by the last Enviar; the whole
     ''' screen reads them from here.
     ''' </summary>
-    Private Cls As New ClsEnvioEcom
+    Private EnvioEcom As New ClsEnvioEcom
 
     ''' <summary>
     ''' Grid columns are fixed in the designer and bound by DataPropertyName. Turning off
@@ -65,12 +65,12 @@ Public Class FrmEnvioMasivoEcom
         Cursor = Cursors.WaitCursor
         Try
             ' .Date drops the time the pickers carry, so the range runs from midnight to midnight.
-            Cls.Cargar(dtpDesde.Value.Date, dtpHasta.Value.Date, ecom_alta.JurisdiccionEcom(txtJurisdiccion.Text), chkSoloErrores.Checked, chkTodas.Checked)
+            EnvioEcom.Cargar(dtpDesde.Value.Date, dtpHasta.Value.Date, ecom_alta.JurisdiccionEcom(txtJurisdiccion.Text), chkSoloErrores.Checked, chkTodas.Checked)
             RefrescarGrilla()
 
             ' lblEstado is only overwritten when nothing is found. Otherwise it keeps its previous
             ' text, which is how the send summary survives the reload after Enviar.
-            If Cls.lstOperaciones.Count = 0 Then
+            If EnvioEcom.lstOperaciones.Count = 0 Then
                 lblEstado.ForeColor = Color.DarkRed
                 lblEstado.Text = "No hay operaciones con estos filtros. Probá marcar 'Ver todas' o usá 'Revisar factura…' para saber por qué una venta no se encoló."
             End If
@@ -89,7 +89,7 @@ Public Class FrmEnvioMasivoEcom
         dgvOperaciones.DataSource = Nothing
         ' colSel has no DataPropertyName, so ticks live only in the grid cells and are lost on
         ' every rebind. That is why selection, colours and totals are redone right after.
-        dgvOperaciones.DataSource = Cls.lstOperaciones
+        dgvOperaciones.DataSource = EnvioEcom.lstOperaciones
 
         'Las enviables arrancan marcadas.
         MarcarTodas(True)
@@ -123,7 +123,7 @@ Public Class FrmEnvioMasivoEcom
 
     Private Sub ActualizarTotales()
         Dim sel = Seleccionadas()
-        lblRegistros.Text = "Seleccionadas: " & sel.Count & " de " & Cls.lstOperaciones.Count
+        lblRegistros.Text = "Seleccionadas: " & sel.Count & " de " & EnvioEcom.lstOperaciones.Count
 
         If sel.Count > 0 Then
             ' Rounding is for display only. Math.Round uses banker's rounding by default, so
@@ -160,12 +160,12 @@ Public Class FrmEnvioMasivoEcom
         Next
     End Sub
 
-    Private Sub btnMarcarTodas_Click(sender As Object, e As EventArgs) Handles mnuMarcarTodas.Click
+    Private Sub mnuMarcarTodas_Click(sender As Object, e As EventArgs) Handles mnuMarcarTodas.Click
         MarcarTodas(True)
         ActualizarTotales()
     End Sub
 
-    Private Sub btnDesmarcarTodas_Click(sender As Object, e As EventArgs) Handles mnuDesmarcarTodas.Click
+    Private Sub mnuDesmarcarTodas_Click(sender As Object, e As EventArgs) Handles mnuDesmarcarTodas.Click
         MarcarTodas(False)
         ActualizarTotales()
     End Sub
@@ -191,7 +191,7 @@ Public Class FrmEnvioMasivoEcom
         Buscar()
     End Sub
 
-    Private Sub btnConfigurar_Click(sender As Object, e As EventArgs) Handles mnuConfigurar.Click
+    Private Sub mnuConfigurar_Click(sender As Object, e As EventArgs) Handles mnuConfigurar.Click
         Using dlg As New DlgCredencialesEcom
             dlg.ShowDialog(Me)
         End Using
@@ -275,7 +275,7 @@ Public Class FrmEnvioMasivoEcom
 
     'Encola las ventas en cuenta corriente sin informar del rango de
     'vencimientos. No envia nada.
-    Private Sub btnSinInformar_Click(sender As Object, e As EventArgs) Handles mnuSinInformar.Click
+    Private Sub mnuSinInformar_Click(sender As Object, e As EventArgs) Handles mnuSinInformar.Click
         Dim desde = dtpDesde.Value.Date
         Dim hasta = dtpHasta.Value.Date
         ' Buscar does not check the order of the dates; this action does, because it writes to the
@@ -317,7 +317,7 @@ Public Class FrmEnvioMasivoEcom
 
     'Diagnostico de una factura: le pasas el id y te dice si se encolo y que
     'la frena.
-    Private Sub btnRevisarFactura_Click(sender As Object, e As EventArgs) Handles mnuRevisarFactura.Click
+    Private Sub mnuRevisarFactura_Click(sender As Object, e As EventArgs) Handles mnuRevisarFactura.Click
         Dim txt = InputBox("Id de la factura a revisar (columna id de la tabla factura):", "Revisar factura", "")
         ' InputBox returns an empty string on Cancel, so Cancel and a blank entry both end here.
         If txt.Trim = "" Then Exit Sub
@@ -354,7 +354,7 @@ Public Class FrmEnvioMasivoEcom
     End Sub
 
     'Simula el alta de la operacion seleccionada sin confirmarla en ECOM.
-    Private Sub btnSimular_Click(sender As Object, e As EventArgs) Handles mnuSimular.Click
+    Private Sub mnuSimular_Click(sender As Object, e As EventArgs) Handles mnuSimular.Click
         Dim op = OperacionActual()
         If op Is Nothing Then
             MessageBox.Show("Posicionate sobre una operación de la grilla para simularla, o usá Configuración > Probar conexión.", "Atención", MessageBoxButtons.OK, MessageBoxIcon.Information)
@@ -392,7 +392,7 @@ Public Class FrmEnvioMasivoEcom
 
     'Consulta el cupo que ECOM le calcula al asociado de la operacion
     'seleccionada, en la jurisdiccion de la operacion.
-    Private Sub btnCupo_Click(sender As Object, e As EventArgs) Handles mnuCupo.Click
+    Private Sub mnuCupo_Click(sender As Object, e As EventArgs) Handles mnuCupo.Click
         Dim op = OperacionActual()
         If op Is Nothing Then
             MessageBox.Show("Seleccione una operación para consultar el cupo del asociado.", "Atención", MessageBoxButtons.OK, MessageBoxIcon.Information)
@@ -444,7 +444,7 @@ Public Class FrmEnvioMasivoEcom
         Cursor = Cursors.WaitCursor
         Dim resumen As String = ""
         Try
-            resumen = Cls.Enviar(cliente, lst, ProgressBar1, LbaDetalle)
+            resumen = EnvioEcom.Enviar(cliente, lst, ProgressBar1, LbaDetalle)
         Catch ex As Exception
             resumen = "El envío se interrumpió: " & ex.Message
         Finally
@@ -453,11 +453,11 @@ Public Class FrmEnvioMasivoEcom
         End Try
 
         ' Read after the Try, so the counters are shown even when the send was interrupted.
-        lblEstado.ForeColor = If(Cls.Fallidas > 0 OrElse Cls.Rebotadas > 0, Color.DarkRed, Color.Green)
-        lblEstado.Text = "Enviadas: " & Cls.Enviadas & " | Con error: " & Cls.Fallidas & " | Rebotadas: " & Cls.Rebotadas
+        lblEstado.ForeColor = If(EnvioEcom.Fallidas > 0 OrElse EnvioEcom.Rebotadas > 0, Color.DarkRed, Color.Green)
+        lblEstado.Text = "Enviadas: " & EnvioEcom.Enviadas & " | Con error: " & EnvioEcom.Fallidas & " | Rebotadas: " & EnvioEcom.Rebotadas
 
         MessageBox.Show(resumen, "Envío a ECOM", MessageBoxButtons.OK,
-            If(Cls.Cortado, MessageBoxIcon.Warning, MessageBoxIcon.Information))
+            If(EnvioEcom.Cortado, MessageBoxIcon.Warning, MessageBoxIcon.Information))
 
         ' If the reload finds rows, the summary above stays in lblEstado; if it finds none, Buscar
         ' replaces it.
@@ -607,7 +607,7 @@ Public Class FrmEnvioMasivoEcom
 
     '###########################################################################
 
-    Private Sub btnExportar_Click(sender As Object, e As EventArgs) Handles mnuExportar.Click
+    Private Sub mnuExportar_Click(sender As Object, e As EventArgs) Handles mnuExportar.Click
         ' AllowUserToAddRows is off, so there is no blank new-row line and zero really means no
         ' operations.
         If dgvOperaciones.Rows.Count = 0 Then

@@ -1,5 +1,5 @@
 Public Class FrmProcesoEcom
-    Dim Cls As New ClsProcesoEcom
+    Dim ProcesoEcom As New ClsProcesoEcom
 
     Sub New()
 
@@ -13,7 +13,7 @@ Public Class FrmProcesoEcom
 
         btnAceptar.Image = My.Resources.Resources.disk
         btnCancelar.Image = My.Resources.Resources.cross
-        dtpFechaImputacion.Value = Cls.LastDay()
+        dtpFechaImputacion.Value = ProcesoEcom.LastDay()
         lblError.Visible = False
     End Sub
 
@@ -21,43 +21,43 @@ Public Class FrmProcesoEcom
         lblError.Text = ""
         ' Only ActualizarDatos enables Guardar again, once every member of the list is found.
         btnAceptar.Enabled = False
-        Dim clsl As New modFunciones.ClsLayout
+        Dim Progreso As New modFunciones.ClsLayout
         
         Try
-            Cls.ImportarArchivo(ProgressBar1, LbaDetalle)
-            clsl.AbrirBarraProgreso(Cls.lstArchivoEcom.Count, "Cargando datos...", ProgressBarStyle.Continuous)
-            dgvDescEcom.DataSource = Cls.lstArchivoEcom
+            ProcesoEcom.ImportarArchivo(ProgressBar1, LbaDetalle)
+            Progreso.AbrirBarraProgreso(ProcesoEcom.lstArchivoEcom.Count, "Cargando datos...", ProgressBarStyle.Continuous)
+            dgvDescEcom.DataSource = ProcesoEcom.lstArchivoEcom
 
             ActualizarDatos()
         Catch ex As Exception
             MessageBox.Show(ex.Message)
         End Try
         ' Closes the progress bar whether or not the import failed.
-        clsl.CerrarBarraProgreso()
+        Progreso.CerrarBarraProgreso()
     End Sub
 
     Private Sub ActualizarDatos()
         ' With an empty list, the labels keep their old values and Guardar stays disabled.
-        If Cls.lstArchivoEcom.Count > 0 Then
+        If ProcesoEcom.lstArchivoEcom.Count > 0 Then
 
-            Dim TotalCuota = Cls.lstArchivoEcom.Sum(Function(l) l.cuota_soc)
-            Dim TotalServicio = Cls.lstArchivoEcom.Sum(Function(l) l.importe_servicio)
+            Dim TotalCuota = ProcesoEcom.lstArchivoEcom.Sum(Function(l) l.cuota_soc)
+            Dim TotalServicio = ProcesoEcom.lstArchivoEcom.Sum(Function(l) l.importe_servicio)
 
             lblTotalCuota.Text = String.Format("Cuota Social: {0:c}", Math.Round(TotalCuota, 2))
             lblTotalServicios.Text = String.Format("Total Servicios: {0:c}", Math.Round(TotalServicio, 2))
-            lblRegistros.Text = "Cantidad de Registros: " & Cls.lstArchivoEcom.Count
+            lblRegistros.Text = "Cantidad de Registros: " & ProcesoEcom.lstArchivoEcom.Count
 
             ' A line whose Asociado.id is 0 is an unmatched member. Pintar, the remove option and
             ' the export all use this same test, and each line must carry an Asociado object.
-            Dim lstSociosNoEncontradon = Cls.lstArchivoEcom.Where(Function(l) l.Asociado.id = 0).ToList()
+            Dim lstSociosNoEncontrados = ProcesoEcom.lstArchivoEcom.Where(Function(l) l.Asociado.id = 0).ToList()
 
-            If lstSociosNoEncontradon.Count > 0 Then
+            If lstSociosNoEncontrados.Count > 0 Then
 
                 lblError.Visible = True
                 lblError.BackColor = Color.Red
-                lblError.Text = "No se encontraron " & lstSociosNoEncontradon.Count & " Asociados"
+                lblError.Text = "No se encontraron " & lstSociosNoEncontrados.Count & " Asociados"
                 Dim msj = ""
-                For Each ae In lstSociosNoEncontradon
+                For Each ae In lstSociosNoEncontrados
                     msj &= ae.nombre & " " & ae.documento & vbCrLf
                 Next
                 ToolTip1.SetToolTip(lblError, msj)
@@ -99,16 +99,16 @@ Public Class FrmProcesoEcom
         Dim ok = False
         ' The transaction is opened before the Try, so the Commit and Rollback below both act on
         ' it.
-        Cls.IniciarTrn()
+        ProcesoEcom.IniciarTrn()
         Try
             ' Disables the form while posting, so a second click cannot start another run.
             Enabled = False
-            Cls.ProcesarDisco(dtpFechaImputacion.Value, ProgressBar1, LbaDetalle)
+            ProcesoEcom.ProcesarDisco(dtpFechaImputacion.Value, ProgressBar1, LbaDetalle)
 
-            Cls.gettrn.Commit()
+            ProcesoEcom.gettrn.Commit()
             ok = True
         Catch ex As Exception
-            Cls.gettrn.Rollback()
+            ProcesoEcom.gettrn.Rollback()
             MessageBox.Show(ex.Message)
             Enabled = True
         End Try
@@ -125,11 +125,11 @@ Public Class FrmProcesoEcom
 
             ' Builds a new list and rebinds it so the grid shows only matched lines. If every line
             ' was unmatched, the list ends empty and ActualizarDatos leaves Guardar disabled.
-            Cls.lstArchivoEcom = Cls.lstArchivoEcom.Where(
+            ProcesoEcom.lstArchivoEcom = ProcesoEcom.lstArchivoEcom.Where(
                 Function(l)
                     Return l.Asociado.id > 0
                 End Function).ToList()
-            dgvDescEcom.DataSource = Cls.lstArchivoEcom
+            dgvDescEcom.DataSource = ProcesoEcom.lstArchivoEcom
 
             ActualizarDatos()
 
@@ -143,9 +143,9 @@ Public Class FrmProcesoEcom
     End Sub
 
     Private Sub ExportarNoEncontradosToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ExportarNoEncontradosToolStripMenuItem.Click
-        Dim aenexportar = Cls.lstArchivoEcom.Where(Function(l) l.Asociado.id = 0).ToList()
+        Dim lstAExportar = ProcesoEcom.lstArchivoEcom.Where(Function(l) l.Asociado.id = 0).ToList()
 
-        If aenexportar.Count = 0 Then
+        If lstAExportar.Count = 0 Then
             MessageBox.Show("No hay asociados sin cargar para exportar.", "Atención", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Return
         End If
@@ -161,7 +161,7 @@ Public Class FrmProcesoEcom
         dgv.Columns.Add("cuota_soc", "Cuota Social")
         dgv.Columns.Add("importe_servicio", "Importe Servicio")
 
-        For Each al As ArchivoEcom In aenexportar
+        For Each al As ArchivoEcom In lstAExportar
             dgv.Rows.Add(al.documento, al.nombre, al.jurisdiccion, al.clave_pres, al.tipo_doc, al.cuota_soc, al.importe_servicio)
         Next
 

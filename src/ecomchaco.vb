@@ -123,7 +123,7 @@ Public Class ecomchaco
                                 If IsNumeric(m.Groups(1).Value) Then
                                     Me.cupo_haber = CDec(m.Groups(1).Value)
                                 Else
-                                    Me.cupo_haber = isDecimales(m.Groups(1).Value)
+                                    Me.cupo_haber = ParsearDecimal(m.Groups(1).Value)
                                 End If
                             Next
                         End If
@@ -156,7 +156,7 @@ Public Class ecomchaco
                                     Me.cupo_disponible = CDec(m.Groups(1).Value)
                                     Exit Sub
                                 Else
-                                    Me.cupo_disponible = isDecimales(m.Groups(1).Value)
+                                    Me.cupo_disponible = ParsearDecimal(m.Groups(1).Value)
                                 End If
                             Next
                             ' Stops scanning lines once the available-amount line has been
@@ -176,7 +176,7 @@ Public Class ecomchaco
     ''' is "." and the decimal separator is ",". If fewer than two characters follow the separator,
     ''' it returns 0.
     ''' </summary>
-    Private Function isDecimales(ByVal Num As String) As Decimal
+    Private Function ParsearDecimal(ByVal Num As String) As Decimal
 
         Dim cadena As String = Num
         Dim cadenaADevolver As String = ""
