@@ -145,10 +145,9 @@ Public Class ClsAltaEcom
                 Dim _Factura As New factura()
                 _Factura.FillByfactura(_Id, _Conn)
 
-                ' A Nothing transaction means each invoice is inserted on its own. A failure on
+                ' No transaction is passed, so each invoice is inserted on its own. A failure on
                 ' one invoice does not undo the ones already queued.
-                Dim _Tran As MySqlTransaction = Nothing
-                Dim _Res As ClsEncoladoResultado = EncolarDesdeFactura(_Factura, _Conn, _Tran)
+                Dim _Res As ClsEncoladoResultado = EncolarDesdeFactura(_Factura, _Conn)
 
                 If _Res.Encolada Then
                     _Cargadas += 1
@@ -270,9 +269,8 @@ Public Class ClsAltaEcom
             Return _Msg.ToString
         End If
 
-        Dim _Tran As MySqlTransaction = Nothing
         ' Only Evaluar is called, so the diagnostic never inserts anything.
-        Dim _Resultado As ClsEncoladoResultado = Evaluar(_Factura, _Conn, _Tran)
+        Dim _Resultado As ClsEncoladoResultado = Evaluar(_Factura, _Conn, Nothing)
 
         If _Resultado.Encolada Then
             _Msg.AppendLine("VEREDICTO: se puede informar. No esta encolada porque la factura se guardo")
@@ -409,9 +407,7 @@ Public Class ClsAltaEcom
         _Op.nro_cuotas = _Cuotas
         _Op.vencimiento = ecom_alta.VencimientoEcom(_Vencimiento)
         _Op.estado = "PENDIENTE"
-        ' The session user must be an entidad, otherwise CType throws and the caller reports an
-        ' exception.
-        _Op.usuario_id = CType(ClsVariablesSesion.Instancia.Usuario, entidad).id
+        _Op.usuario_id = ClsVariablesSesion.Instancia.Usuario.id
 
         Dim _Entero As Integer = 0
         Dim _Deci As String = "00"

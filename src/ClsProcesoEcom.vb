@@ -78,7 +78,7 @@ Class ClsProcesoEcom
                         obj.situ_revis = linea.Substring(84, 1)
                         lstArchivoEcom.Add(obj)
                         Progress.Value += linea.Length
-                        Lba.Text = CStr(Math.Round(((Progress.Value * 100) / Progress.Maximum), 2)) & "%"
+                        Lba.Text = Math.Round(((Progress.Value * 100) / Progress.Maximum), 2) & "%"
                         Application.DoEvents()
                     End If
                     linea = sr.ReadLine()
@@ -86,8 +86,7 @@ Class ClsProcesoEcom
             End Using
 
 
-            Dim lstCli = New List(Of cliente)
-            lstCli = cliente.FillListByClienteDnis((From ae As ArchivoEcom In lstArchivoEcom
+            Dim lstCli = cliente.FillListByClienteDnis((From ae As ArchivoEcom In lstArchivoEcom
                                                    Select CUInt(ae.documento)).Distinct.ToList, getConn, True)
             ' Find takes the first match, so when several clients share a document number, the one
             ' with the highest entidad_id wins.
@@ -108,7 +107,7 @@ Class ClsProcesoEcom
                 End If
             Next obj
             Progress.Value = Progress.Maximum
-            Lba.Text = CStr(100) & "%"
+            Lba.Text = "100%"
         End If
         file = Nothing
     End Sub
@@ -144,8 +143,7 @@ Class ClsProcesoEcom
         'Descuenta cuota social y rectificaciones de cta cte.
         For Each Adh As ArchivoEcom In lstArchivoEcom
             Dim Total As Decimal = Adh.importe_servicio + Adh.cuota_soc
-            Dim LstDiario As New List(Of libro_diario)
-            LstDiario = libro_diario.FillSaldosClienteAlFechaCuentas(Adh.Asociado, Vencimiento, cta_str, "l.vencimiento")
+            Dim LstDiario As List(Of libro_diario) = libro_diario.FillSaldosClienteAlFechaCuentas(Adh.Asociado, Vencimiento, cta_str, "l.vencimiento")
 
             If LstDiario.Count > 0 Then
                 ' Debts are sorted by their position in the priority list. Accounts missing from
@@ -218,7 +216,7 @@ Class ClsProcesoEcom
 
             With Progress
                 .Value += 1
-                Lba.Text = CStr(Math.Round(((Progress.Value * 100) / Progress.Maximum), 2)) & "%"
+                Lba.Text = Math.Round(((Progress.Value * 100) / Progress.Maximum), 2) & "%"
                 Application.DoEvents()
             End With
         Next Adh

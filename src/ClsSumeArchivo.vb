@@ -119,7 +119,7 @@ Public Class ClsSumeArchivo
                 ln.NroServicio = ultimoNro
                 InsertarLinea(ln, R.Archivo, ahora, cn, tran)
                 '<summary>Queda enviada a SUME: "EN ARCHIVO" hasta que se conozca su resultado.</summary>
-                ln.Operacion.RegistrarResultado("EN ARCHIVO", "SUME " & R.Archivo & " - Nro. servicio " & CStr(ln.NroServicio) & If(ln.CuilCalculado, " (CUIL calculado " & ln.Cuil & ")", ""), cn, tran)
+                ln.Operacion.RegistrarResultado("EN ARCHIVO", "SUME " & R.Archivo & " - Nro. servicio " & ln.NroServicio & If(ln.CuilCalculado, " (CUIL calculado " & ln.Cuil & ")", ""), cn, tran)
                 sb.Append(ln.ToCsv()).Append(vbCrLf)
             Next
 
@@ -205,7 +205,7 @@ Public Class ClsSumeArchivo
         '<summary>Cuotas.</summary>
         L.Cuotas = Op.nro_cuotas
         If L.Cuotas < 1 OrElse L.Cuotas > 999 Then
-            motivo = "Cantidad de cuotas invalida (" & CStr(Op.nro_cuotas) & ")."
+            motivo = "Cantidad de cuotas invalida (" & Op.nro_cuotas & ")."
             Return Nothing
         End If
 
@@ -228,7 +228,7 @@ Public Class ClsSumeArchivo
             cmd.Parameters.AddWithValue("?generado", generado)
             cmd.Parameters.AddWithValue("?ecom_alta_id", L.Operacion.id)
             cmd.Parameters.AddWithValue("?nro_servicio", L.NroServicio)
-            cmd.Parameters.AddWithValue("?entidad_ecom", CType(L.EntidadSume, Object))
+            cmd.Parameters.AddWithValue("?entidad_ecom", L.EntidadSume)
             cmd.Parameters.AddWithValue("?tipo_servicio", L.TipoServicio)
             cmd.Parameters.AddWithValue("?cuil", L.Cuil)
             cmd.Parameters.AddWithValue("?cuil_calculado", If(L.CuilCalculado, 1, 0))
@@ -236,7 +236,7 @@ Public Class ClsSumeArchivo
             cmd.Parameters.AddWithValue("?importe", L.Importe)
             cmd.Parameters.AddWithValue("?cuotas", L.Cuotas)
             cmd.Parameters.AddWithValue("?descripcion", L.Descripcion)
-            cmd.Parameters.AddWithValue("?usuario_id", CType(ClsVariablesSesion.Instancia.Usuario, entidad).id)
+            cmd.Parameters.AddWithValue("?usuario_id", ClsVariablesSesion.Instancia.Usuario.id)
             cmd.ExecuteNonQuery()
         End Using
     End Sub
@@ -490,7 +490,7 @@ Public Class ClsSumeArchivo
             ' se deja como esta.</summary>
             If op.id <> 0 AndAlso op.estado = "EN ARCHIVO" Then
                 op.RegistrarResultado(If(aceptada, "ENVIADA", "ERROR"),
-                                       "SUME " & archivo & " nro " & CStr(nro) & ": " & If(texto = "", If(aceptada, "aceptada", "rechazada"), texto), cn, tran)
+                                       "SUME " & archivo & " nro " & nro & ": " & If(texto = "", If(aceptada, "aceptada", "rechazada"), texto), cn, tran)
             End If
             tran.Commit()
         Catch

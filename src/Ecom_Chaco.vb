@@ -126,14 +126,12 @@ Public Class ecomchaco
             Me.html = w.Frames("Contenido").Document.All(0).InnerHtml
             Me.htmlInterpretado = w.Frames("Contenido").Document.All(0).InnerText
 
-            Dim analizar As String = Me.htmlInterpretado
-
             Dim vOkJuris As Boolean = False
-            If analizar.Length > 0 Then
+            If Me.htmlInterpretado.Length > 0 Then
                 ' Passing vbCrLf where a Char is expected keeps only its first character, so lines
                 ' split on the carriage return and each later piece starts with the line feed; the
                 ' Contains and regex tests below still match inside such pieces.
-                Dim vArray As String() = analizar.Split(vbCrLf)
+                Dim vArray As String() = Me.htmlInterpretado.Split(vbCrLf)
                 For b = 0 To vArray.Length - 1
                     Dim registro As String = vArray(b)
 
@@ -163,9 +161,7 @@ Public Class ecomchaco
                             Else
                                 vPattern = FechaHoy.AddMonths(-1).Year & "([0-9]{0,2}([0-9]{3})*(" & Regex.Escape(decimalSeparator) & "[0-9]{2}))"
                             End If
-                            Dim aMatchCollection As MatchCollection
-                            aMatchCollection = Regex.Matches(registro, vPattern, RegexOptions.IgnoreCase)
-                            For Each aMatch As Match In aMatchCollection
+                            For Each aMatch As Match In Regex.Matches(registro, vPattern, RegexOptions.IgnoreCase)
                                 ' The matched text is converted to Decimal with the current
                                 ' culture's separators.
                                 If IsNumeric(aMatch.Groups(1).Value) Then
@@ -181,9 +177,7 @@ Public Class ecomchaco
                             ' whitespace stays in the capture. Only the last numeric match is
                             ' kept.
                             Dim vPattern As String = "([0-9]{0,3}(" & Regex.Escape(groupSeparator) & "[0-9]{3})*(" & Regex.Escape(decimalSeparator) & "[0-9]{2}\s))"
-                            Dim aMatchCollection As MatchCollection
-                            aMatchCollection = Regex.Matches(registro, vPattern, RegexOptions.IgnoreCase)
-                            For Each aMatch As Match In aMatchCollection
+                            For Each aMatch As Match In Regex.Matches(registro, vPattern, RegexOptions.IgnoreCase)
                                 If IsNumeric(aMatch.Groups(1).Value) Then
                                     cupo_afectado = aMatch.Groups(1).Value
                                 End If
@@ -195,9 +189,7 @@ Public Class ecomchaco
                             ' Lowercasing leaves the digits and separators unchanged.
                             registro = registro.ToLower.Replace("Cupo Disponible Actual".ToLower, "")
                             Dim vPattern As String = "([0-9]{0,3}(" & Regex.Escape(groupSeparator) & "[0-9]{3})*(" & Regex.Escape(decimalSeparator) & "[0-9]{2}))"
-                            Dim aMatchCollection As MatchCollection
-                            aMatchCollection = Regex.Matches(registro, vPattern, RegexOptions.IgnoreCase)
-                            For Each aMatch As Match In aMatchCollection
+                            For Each aMatch As Match In Regex.Matches(registro, vPattern, RegexOptions.IgnoreCase)
                                 If IsNumeric(aMatch.Groups(1).Value) Then
                                     cupo_disponible = aMatch.Groups(1).Value
                                     ' The first numeric match ends all page handling. The Exit For
@@ -231,7 +223,7 @@ Public Class ecomchaco
                 vNumero &= n
                 If vNumero.Contains(decimalSeparator) Then
                     If cantDecimales = 2 And IsNumeric(vNumero) Then
-                        Return CDec((vNumero))
+                        Return CDec(vNumero)
                     Else
                         cantDecimales += 1
                     End If
