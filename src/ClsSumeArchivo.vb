@@ -25,10 +25,10 @@ Public Class ClsSumeArchivo
     Public Const RESULTADO_RECHAZADA As String = "RECHAZADA"
 #End Region
 
-    '<summary>Encabezado del archivo SUME (primera linea del archivo generado).</summary>
+    ''' <summary>Encabezado del archivo SUME (primera linea del archivo generado).</summary>
     Public Shared ReadOnly ENCABEZADO As String = "EntidadId,ServicioEntidadNro,ServicioTipo,AfiliadoCUIL,JurisdiccionId,Importe,TNA,CantCuotas,Gastos,Descripción"
 
-    '<summary>Maximo de caracteres para "Descripción".</summary>
+    ''' <summary>Maximo de caracteres para "Descripción".</summary>
     Private Const LARGO_DESCRIPCION As Integer = 50
 
     ''' <summary>
@@ -43,19 +43,19 @@ Public Class ClsSumeArchivo
         Dim R As New ClsSumeGeneracion
         R.Archivo = Path.GetFileName(ruta)
 
-        '<summary>El identificador de esta mutual en SUME (se configura una vez).</summary>
+        ' El identificador de esta mutual en SUME (se configura una vez).
         Dim entidadSume = ClsEcomConfig.EntidadSume
         ' The mutual's id is limited to 4 characters, the same limit applied to the jurisdiction.
         If entidadSume = "" OrElse entidadSume.Length > 4 Then
             Throw New Exception("El identificador de la mutual en SUME ('" & entidadSume & "') no es valido. Configure el parametro ECOM_SUME_ENTIDAD (o ECOM_ASOCIACION).")
         End If
-        '<summary>Tipo de servicio SUME para adelantos de sueldo y para ordenes de compra (ambos configurables).</summary>
+        ' Tipo de servicio SUME para adelantos de sueldo y para ordenes de compra (ambos configurables).
         Dim tipoServicio = ClsEcomConfig.TipoServicioSume
         Dim tipoServicioOrden = ClsEcomConfig.TipoServicioSumeOrden
 
         Dim cn = ClsVariablesSesion.Instancia.getConn
 
-        '<summary>Los datos de la persona afiliada (CUIL) viven en entidad, no en ecom_alta.</summary>
+        ' Los datos de la persona afiliada (CUIL) viven en entidad, no en ecom_alta.
         Dim personas = CargarPersonas(lst.Where(Function(o) o.v_EsEnviable).Select(Function(o) o.entidad_id), cn)
 
         Dim lineas As New List(Of LineaSume)
@@ -70,19 +70,18 @@ Public Class ClsSumeArchivo
         Next
 
         If lineas.Count = 0 Then
-            '<summary>No hay nada para enviar: no se genera archivo.</summary>
+            ' No hay nada para enviar: no se genera archivo.
             Return R
         End If
 
         Dim tran = cn.BeginTransaction()
         Dim escrito As Boolean = False
         Try
-            '<summary>SERIALIZAR las generaciones SUME.
+            ' SERIALIZAR las generaciones SUME.
             ' El numero de servicio (ServicioEntidadNro) es secuencial y no puede repetirse.
             ' Dos generaciones en paralelo compartirian ese rango y chocarian. Por eso se toma
             ' el candado (FOR UPDATE) ANTES de calcular el siguiente numero, y se mantiene
             ' hasta el COMMIT (incluido armar el archivo y marcarlo).
-            '</summary>
             Dim ultimoNro As Long
             Dim ahora As Date
             Using cmd As New MySqlCommand("SELECT COALESCE(MAX(nro_servicio),0) FROM ecom_sume_linea FOR UPDATE", cn, tran)
@@ -93,10 +92,10 @@ Public Class ClsSumeArchivo
                 ahora = CDate(cmd.ExecuteScalar())
             End Using
 
-            '<summary>RE-CHEQUEO bajo bloqueo: entre que se evaluaron los candidatos y se llego aca
+            ' RE-CHEQUEO bajo bloqueo: entre que se evaluaron los candidatos y se llego aca
             ' (sobre todo si espero el candado) otro usuario pudo haber enviado algo o ponerlo
             ' en otro archivo. Vuelvo a bloquear cada operacion y me quedo solo con las que siguen
-            ' disponibles; el resto se excluye de este archivo.</summary>
+            ' disponibles; el resto se excluye de este archivo.
             Dim siguenDisponibles = IdsEnviables(lineas.Select(Function(l) l.Operacion.id), cn, tran)
             ' ToList snapshots the lost lines so lineas can be modified inside the loop.
             For Each perdidaPorOtro In lineas.Where(Function(L) Not siguenDisponibles.Contains(L.Operacion.id)).ToList()
@@ -104,7 +103,7 @@ Public Class ClsSumeArchivo
                 lineas.Remove(perdidaPorOtro)
             Next
             If lineas.Count = 0 Then
-                '<summary>Todo lo que habia se fue mientras tanto: no se genera.</summary>
+                ' Todo lo que habia se fue mientras tanto: no se genera.
                 tran.Rollback()
                 Return R
             End If
@@ -118,7 +117,7 @@ Public Class ClsSumeArchivo
                 ultimoNro += 1
                 ln.NroServicio = ultimoNro
                 InsertarLinea(ln, R.Archivo, ahora, cn, tran)
-                '<summary>Queda enviada a SUME: "EN ARCHIVO" hasta que se conozca su resultado.</summary>
+                ' Queda enviada a SUME: "EN ARCHIVO" hasta que se conozca su resultado.
                 ln.Operacion.RegistrarResultado("EN ARCHIVO", "SUME " & R.Archivo & " - Nro. servicio " & ln.NroServicio & If(ln.CuilCalculado, " (CUIL calculado " & ln.Cuil & ")", ""), cn, tran)
                 sb.Append(ln.ToCsv()).Append(vbCrLf)
             Next
@@ -175,7 +174,7 @@ Public Class ClsSumeArchivo
         Dim p As DatosPersona = Nothing
         personas.TryGetValue(Op.entidad_id, p)
 
-        '<summary>CUIL: si no esta cargado o no es valido, se calcula.</summary>
+        ' CUIL: si no esta cargado o no es valido, se calcula.
         Dim cuilCargado = SoloDigitos(If(p Is Nothing, "", p.Cuil))
         If CuilValido(cuilCargado, Op.dni) Then
             L.Cuil = cuilCargado
@@ -188,28 +187,28 @@ Public Class ClsSumeArchivo
             End If
         End If
 
-        '<summary>Jurisdiccion SUME.</summary>
+        ' Jurisdiccion SUME.
         L.Jurisdiccion = ecom_alta.JurisdiccionEcom(Op.jurisdiccion)
         If L.Jurisdiccion = "" OrElse L.Jurisdiccion.Length > 4 Then
             motivo = "Jurisdiccion invalida ('" & Op.jurisdiccion & "')."
             Return Nothing
         End If
 
-        '<summary>Importe y si es cero.</summary>
+        ' Importe y si es cero.
         L.Importe = Math.Round(Op.v_ImporteTotal, 2)
         If L.Importe <= 0 Then
             motivo = "Importe en cero."
             Return Nothing
         End If
 
-        '<summary>Cuotas.</summary>
+        ' Cuotas.
         L.Cuotas = Op.nro_cuotas
         If L.Cuotas < 1 OrElse L.Cuotas > 999 Then
             motivo = "Cantidad de cuotas invalida (" & Op.nro_cuotas & ")."
             Return Nothing
         End If
 
-        '<summary>Tipo de servicio SUME: orden de compra (descripcion "OC...") o adelanto de sueldo.</summary>
+        ' Tipo de servicio SUME: orden de compra (descripcion "OC...") o adelanto de sueldo.
         Dim esOrden As Boolean = If(Op.descripcion, "").StartsWith("OC")
         L.TipoServicio = If(esOrden, tipoOrden, tipoServicio)
         L.Descripcion = LimpiarDescripcion(Op.descripcion)
@@ -265,7 +264,7 @@ Public Class ClsSumeArchivo
         Return R
     End Function
 
-    '<summary>Cuil y sexo de las personas (se guardan en entidad).</summary>
+    ''' <summary>Cuil y sexo de las personas (se guardan en entidad).</summary>
     Private Shared Function CargarPersonas(ids As IEnumerable(Of Integer), cn As MySqlConnection) As Dictionary(Of Integer, DatosPersona)
         Dim R As New Dictionary(Of Integer, DatosPersona)
         ' Ids of zero or less are not looked up. Those operations get no person, so the CUIL is
@@ -309,18 +308,18 @@ Public Class ClsSumeArchivo
         Dim sep As Char = DetectarSeparador(lineas(0))
         Dim primera = Partir(lineas(0), sep)
 
-        '<summary>Columna del nro de servicio y columna del estado (-1 = no se pudo ubicar).</summary>
+        ' Columna del nro de servicio y columna del estado (-1 = no se pudo ubicar).
         Dim colServicio As Integer = -1
         Dim colEstado As Integer = -1
 
-        '<summary>Columna del texto del motivo (-1 = ninguna).</summary>
+        ' Columna del texto del motivo (-1 = ninguna).
         Dim colMotivo As Integer = -1
 
-        '<summary>Si la segunda columna de la primera linea no es numerica, hay encabezado rotulado.</summary>
+        ' Si la segunda columna de la primera linea no es numerica, hay encabezado rotulado.
         Dim tieneEncabezado As Boolean = Not EsNumero(If(primera.Length > 1, primera(1), ""))
 
         If tieneEncabezado Then
-            '<summary>Caso rotulado: hay que reconocer las columnas por el nombre.</summary>
+            ' Caso rotulado: hay que reconocer las columnas por el nombre.
             For j = 0 To primera.Length - 1
                 Dim col = Normalizar(primera(j))
                 ' AndAlso binds tighter than OrElse, so this reads SERVICIOENTIDADNRO, or NRO with
@@ -341,7 +340,7 @@ Public Class ClsSumeArchivo
                 Throw New Exception("No se reconoce la columna del Nro. de servicio en el encabezado:" & vbCrLf & lineas(0) & vbCrLf & vbCrLf & "Pasale el archivo a sistemas para adaptar la lectura.")
             End If
         Else
-            '<summary>Caso del archivo SUME estándar (sin rotulos): columnas fijas.</summary>
+            ' Caso del archivo SUME estándar (sin rotulos): columnas fijas.
             colServicio = 1 : colMotivo = 10
         End If
 
@@ -377,9 +376,8 @@ Public Class ClsSumeArchivo
             End Select
         Next
 
-        '<summary>Lineas de los archivos tocados por esta respuesta que siguen sin resolver.
+        ' Lineas de los archivos tocados por esta respuesta que siguen sin resolver.
         ' Se confirman desde ConfirmarSinRespuesta.
-        '</summary>
         For Each arc In R.Archivos
             R.SinRespuesta += ContarSinResolver(arc, cn)
         Next
@@ -486,8 +484,8 @@ Public Class ClsSumeArchivo
 
             Dim op As New ecom_alta()
             op.FillByecom_alta(ecomAltaId, cn)
-            '<summary>La operacion solo se actualiza si sigue "EN ARCHIVO"; si cambio mientras tanto,
-            ' se deja como esta.</summary>
+            ' La operacion solo se actualiza si sigue "EN ARCHIVO"; si cambio mientras tanto,
+            ' se deja como esta.
             If op.id <> 0 AndAlso op.estado = "EN ARCHIVO" Then
                 op.RegistrarResultado(If(aceptada, "ENVIADA", "ERROR"),
                                        "SUME " & archivo & " nro " & nro & ": " & If(texto = "", If(aceptada, "aceptada", "rechazada"), texto), cn, tran)
@@ -515,7 +513,7 @@ Public Class ClsSumeArchivo
     ''' la linea fue ACEPTADA o RECHAZADA.
     ''' </summary>
     Private Shared Function EsAceptada(estado As String, mensaje As String) As Boolean
-        '<summary>Si viene el estado, se toma en primera instancia.</summary>
+        ' Si viene el estado, se toma en primera instancia.
         Dim e = Normalizar(estado)
         If e <> "" Then
             ' Rejection words are checked before acceptance words because Normalizar drops spaces,
@@ -529,7 +527,7 @@ Public Class ClsSumeArchivo
             Next
         End If
 
-        '<summary>Sin estado reconocible: basta con que no haya mensaje de error.</summary>
+        ' Sin estado reconocible: basta con que no haya mensaje de error.
         Dim m = Normalizar(mensaje)
         ' A row with no state and an empty message counts as accepted.
         If m = "" Then Return True
@@ -562,7 +560,7 @@ Public Class ClsSumeArchivo
     Public Shared Function CalcularCuil(dni As Integer, sexo As String) As String
         ' The limit keeps the dni to 8 digits so the CUIL is 11 digits.
         If dni <= 0 OrElse dni > 99999999 Then Return ""
-        '<summary>Sexo: "Masculino"/"Femenino".</summary>
+        ' Sexo: "Masculino"/"Femenino".
         Dim s = UCase(If(sexo, "").Trim())
         Dim esMasculino As Boolean
         ' Only the first letter is read, ignoring case.
@@ -579,13 +577,13 @@ Public Class ClsSumeArchivo
         Dim cuil = prefijo & sDni
         Dim dv = DigitoVerificador(cuil)
         If dv = 10 Then
-            '<summary>dv 10: se usa el prefijo 23.</summary>
+            ' dv 10: se usa el prefijo 23.
             Return "23" & sDni & If(esMasculino, "9", "4")
         End If
         Return cuil & dv.ToString()
     End Function
 
-    '<summary>Digito verificador del cuil (modulo 11) sobre los primeros 10 digitos.</summary>
+    ''' <summary>Digito verificador del cuil (modulo 11) sobre los primeros 10 digitos.</summary>
     Private Shared Function DigitoVerificador(diez As String) As Integer
         Dim coef() As Integer = {5, 4, 3, 2, 7, 6, 5, 4, 3, 2}
         Dim sum = 0
@@ -602,7 +600,7 @@ Public Class ClsSumeArchivo
 
 #Region "Utilidades"
 
-    '<summary>El archivo SUME usa la coma como separador: no admite comas, punto y coma, comillas ni saltos en la descripcion.</summary>
+    ''' <summary>El archivo SUME usa la coma como separador: no admite comas, punto y coma, comillas ni saltos en la descripcion.</summary>
     Public Shared Function LimpiarDescripcion(s As String) As String
         Dim d = If(s, "")
         ' The characters are replaced before truncating, and Truncar trims again, so the result
@@ -615,7 +613,7 @@ Public Class ClsSumeArchivo
 
     Private Shared Function LeerLineas(ruta As String) As List(Of String)
         Dim bytes = File.ReadAllBytes(ruta)
-        '<summary>UTF-8 estricto: si el archivo no es UTF-8 valido (p.ej. ANSI/Latin-1), se lee como ANSI.</summary>
+        ' UTF-8 estricto: si el archivo no es UTF-8 valido (p.ej. ANSI/Latin-1), se lee como ANSI.
         Dim txt As String
         Try
             ' Passing True makes invalid bytes throw instead of being replaced, which is what
@@ -631,7 +629,7 @@ Public Class ClsSumeArchivo
         Return txt.Replace(vbCrLf, vbLf).Replace(vbCr, vbLf).Split({ControlChars.Lf}).ToList()
     End Function
 
-    '<summary>El que se encuentre mas veces en la linea gana.</summary>
+    ''' <summary>El que se encuentre mas veces en la linea gana.</summary>
     Private Shared Function DetectarSeparador(linea As String) As Char
         Return {","c, ";"c, ControlChars.Tab}.OrderByDescending(Function(c) linea.Count(Function(x) x = c)).First()
     End Function
