@@ -1,6 +1,6 @@
 ''' <summary>
-''' Resultado del flujo completo evt_post sin guardar. Muestra en pantalla lo que
-''' va a pasar cuando se grabe: pantallas navegadas, ejecutivo y datos del WS.
+''' Resultado del flujo completo de alta sin grabar. Muestra en pantalla lo que
+''' va a pasar cuando se grabe: pasos seguidos, agente segun ECOM y datos de P008_03.
 ''' Uso: basado en resultado. Arma la vista previa de la ficha.
 ''' </summary>
 Public Class ClsEcomSimulacion

@@ -47,7 +47,7 @@ Public Class ClsEnvioEcom : Inherits modEntities.ClsMain
             Progress.Maximum = lstAEnviar.Count
         End If
 
-        Dim CaidoCon As Integer = 0
+        Dim CaidosConsecutivos As Integer = 0
 
         ' This sends lstAEnviar, not lstOperaciones; Cargar fills only the latter.
         For Each op In lstAEnviar
@@ -72,8 +72,8 @@ Public Class ClsEnvioEcom : Inherits modEntities.ClsMain
 
                 op.RegistrarResultado("REBOTADA", Resultado.Mensaje, getConn, Nothing)
                 _Rebotadas += 1
-                CaidoCon += 1
-                If CaidoCon >= MAX_CAIDO_CONSECUTIVO Then
+                CaidosConsecutivos += 1
+                If CaidosConsecutivos >= MAX_CAIDO_CONSECUTIVO Then
                     _Cortado = True
                     ' Operations after the cut are never touched and keep their previous state.
                     Exit For
@@ -83,13 +83,13 @@ Public Class ClsEnvioEcom : Inherits modEntities.ClsMain
 
                 op.RegistrarResultado("ENVIADA", Resultado.Mensaje, getConn, Nothing)
                 _Enviadas += 1
-                CaidoCon = 0
+                CaidosConsecutivos = 0
 
             Else
 
                 op.RegistrarResultado("ERROR", Resultado.Mensaje, getConn, Nothing)
                 _Fallidas += 1
-                CaidoCon = 0
+                CaidosConsecutivos = 0
 
             End If
 

@@ -33,19 +33,19 @@ Class ClsProcesoEcom
         Archivo = Nothing
 
 
-        Dim file As New OpenFileDialog
-        file.Title = "Archivo de descuento Ecom"
-        file.Filter = "Archivos soportados|*.txt;*.txt;"
-        file.FileName = ""
-        If file.ShowDialog() = DialogResult.OK Then
+        Dim dlg As New OpenFileDialog
+        dlg.Title = "Archivo de descuento Ecom"
+        dlg.Filter = "Archivos soportados|*.txt;*.txt;"
+        dlg.FileName = ""
+        If dlg.ShowDialog() = DialogResult.OK Then
 
-            Using sr As New StreamReader(file.FileName, System.Text.Encoding.Default)
+            Using sr As New StreamReader(dlg.FileName, System.Text.Encoding.Default)
                 Dim texto As String
                 Dim linea As String = ""
                 ' The text is read whole only to size the progress bar; records are read through sr.
-                texto = My.Computer.FileSystem.ReadAllText(file.FileName)
+                texto = My.Computer.FileSystem.ReadAllText(dlg.FileName)
 
-                Archivo = ClsArchivoProcesado.Leer("ECOM", "DESCUENTO", file.FileName)
+                Archivo = ClsArchivoProcesado.Leer("ECOM", "DESCUENTO", dlg.FileName)
 
                 Progress.Minimum = 0
                 Progress.Value = 0
@@ -109,7 +109,7 @@ Class ClsProcesoEcom
             Progress.Value = Progress.Maximum
             Lba.Text = "100%"
         End If
-        file = Nothing
+        dlg = Nothing
     End Sub
 
     Public Sub ProcesarDisco(ByVal Vencimiento As Date, ByVal Progress As ProgressBar, ByVal Lba As Label)
